@@ -1,0 +1,50 @@
+Imports System.Threading
+Imports System.Windows.Forms
+
+Partial Public Class BoxOuiNon
+
+    Dim question As String
+    Dim mode As String
+    Dim _reponse As String = ""
+    Public ReadOnly Property reponse As String
+        Get
+            Return _reponse
+        End Get
+
+    End Property
+    Private Shared splash As FormOuiNon = Nothing
+    ''' <summary>
+    ''' OuiNon
+    ''' </summary>
+    ''' <param name="LaQuestion">Question posée</param>
+    ''' <param name="LeMode">Type de réponse</param>
+    Public Sub New(ByVal LaQuestion As String, ByVal LeMode As String)
+
+        question = LaQuestion
+        mode = LeMode
+        ' The form runs its own message loop on a separate thread, so this constructor can block
+        ' until the user answers.
+        Dim newThread As Thread = New Thread(New ThreadStart(AddressOf go))
+        newThread.Start()
+
+        ' Polls every 500 ms: splash stays Nothing until the other thread has created it, and
+        ' bouton stays empty until a button sets it.
+        Do
+            Thread.Sleep(500)
+        Loop While splash Is Nothing OrElse splash.bouton = ""
+        _reponse = splash.bouton
+        Debug.WriteLine("Reponse = " & _reponse)
+        Me.CloseSplash()
+    End Sub
+
+    Private Sub go()
+
+        splash = New FormOuiNon(question, mode)
+        splash.bouton = ""
+        Application.Run(splash)
+
+
+    End Sub
+
+    
+End Class

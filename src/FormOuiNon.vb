@@ -1,0 +1,111 @@
+Public Class FormOuiNon
+    Public bouton As String
+
+    Private Const kNumAnimationCells As Integer = 8
+
+    Private bmpSplash As Bitmap
+    Private BMPmain As Bitmap
+
+    Private g As Graphics
+    Private splashRegion As Rectangle
+    Private splashSrc As Rectangle
+    Private redrawSrc As Rectangle
+    Private Echelle As Single
+
+    Private rectYes As Rectangle
+    Private rectNo As Rectangle
+    Private rectOK As Rectangle
+    Private _Mode As String
+
+    Private Sub SplashForm_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Set the display text.
+        Me.Text = ""
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.ControlBox = False
+        Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
+        Me.WindowState = FormWindowState.Maximized
+        Me.Menu = Nothing
+
+        splashRegion.X = (Screen.PrimaryScreen.Bounds.Width - BMPmain.Width) / 2
+        splashRegion.Y = (Screen.PrimaryScreen.Bounds.Height - BMPmain.Height) / 3
+        splashRegion.Width = BMPmain.Width
+        splashRegion.Height = BMPmain.Height
+
+        splashSrc.X = 0
+        splashSrc.Y = 0
+        splashSrc.Width = BMPmain.Width
+        splashSrc.Height = BMPmain.Height
+
+        g = Me.CreateGraphics()
+        g.Clip = New Region(splashRegion)
+
+        Draw(True)
+    End Sub
+
+    Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
+        Draw(True)
+    End Sub
+
+    Protected Overrides Sub OnPaintBackground(ByVal e As System.Windows.Forms.PaintEventArgs)
+    End Sub
+
+    Public Sub KillMe(ByVal o As System.Object, ByVal e As System.EventArgs)
+        If Me.BMPmain IsNot Nothing Then
+            Me.BMPmain.Dispose()
+            Me.BMPmain = Nothing
+        End If
+        Me.Close()
+    End Sub
+
+    Protected Sub Draw(ByVal state As Object)
+        System.Diagnostics.Debug.WriteLine("drawing")
+        Draw(False)
+    End Sub
+
+    Protected Sub Draw(ByVal bFullImage As Boolean)
+        If g Is Nothing Then
+            Return
+        End If
+
+        SyncLock Me
+            If (bFullImage) Then
+                Cursor.Current = Cursors.Default
+                dessin.DrawAlpha(g, BMPmain, 210, splashRegion.X, splashRegion.Y)
+            End If
+
+        End SyncLock
+    End Sub
+
+    Private Sub SplashForm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+
+    End Sub
+
+    Private Sub SplashForm_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If _Mode = "ouinon" Then
+            'Si clic dans bouton YES
+            If e.X > rectYes.X + splashRegion.X And e.X < rectYes.X + splashRegion.X + rectYes.Width Then
+                If e.Y > rectYes.Y + splashRegion.Y And e.Y < rectYes.Y + splashRegion.Y + rectYes.Height Then
+                    bouton = "YES"
+                End If
+            End If
+
+            'Si clic dans bouton NO
+            If e.X > rectNo.X + splashRegion.X And e.X < rectNo.X + splashRegion.X + rectNo.Width Then
+                If e.Y > rectNo.Y + splashRegion.Y And e.Y < rectNo.Y + splashRegion.Y + rectNo.Height Then
+                    bouton = "NO"
+                End If
+            End If
+        Else
+            'Si clic dans bouton OK
+            If e.X > rectOK.X + splashRegion.X And e.X < rectOK.X + splashRegion.X + rectOK.Width Then
+                If e.Y > rectOK.Y + splashRegion.Y And e.Y < rectOK.Y + splashRegion.Y + rectOK.Height Then
+                    bouton = "OK"
+
+                End If
+            End If
+        End If
+
+    End Sub
+
+End Class

@@ -1,0 +1,6 @@
+Public NotInheritable Class GradientFill
+    Public Enum FillDirection As Integer
+        LeftToRight = 0
+        TopToBottom = 1
+    End Enum
+End Class

@@ -1,0 +1,62 @@
+Imports System.Xml
+''' <summary>
+''' Holds one XML document and the path given to load; SaveTo writes back to that path.
+''' </summary>
+Public Class xmlfile
+    Dim doc As New Xml.XmlDocument
+    Dim LocalPath As String
+
+    ReadOnly Property getxml()
+        Get
+            Return doc
+        End Get
+    End Property
+
+    ReadOnly Property getfilename()
+        Get
+            Return LocalPath
+        End Get
+    End Property
+
+    Public Function load(ByVal FilePathName As String) As Boolean
+        ' FilePathName is appended as-is, so it needs its own leading backslash, like the "\xml"
+        ' paths built on cheminCourant elsewhere.
+        LocalPath = cheminCourant & FilePathName
+        If IO.File.Exists(LocalPath) Then
+            doc = New Xml.XmlDocument
+            doc.Load(LocalPath)
+            Return True
+        Else
+            ' On a missing file doc keeps its previous content, but LocalPath has already changed,
+            ' so a later SaveTo writes to the new path.
+            Return False
+        End If
+    End Function
+
+    Public Function SaveTo(ByVal XmlDoc As XmlDocument) As Boolean
+        ''[Entrées]    
+        '' XmlDoc      : Le document xml à sauvegarder
+        ''[Sorties]    True si la sauvegarde a réussi
+        ''[Action]     Sauve le document dans le fichier spécifié dans 'Load'
+
+        If IO.File.Exists(LocalPath) Then
+            ' The old file is gone before writing starts; a failure below leaves no file at
+            ' LocalPath.
+            IO.File.Delete(LocalPath)
+        End If
+
+        Try
+            ' Formate le fichier
+            Dim writ As New Xml.XmlTextWriter(LocalPath, Nothing)
+            writ.Formatting = Xml.Formatting.Indented
+            XmlDoc.Save(writ)
+            writ.Close()
+            Return True
+        Catch ex As Exception
+            MsgBox("Impossible d'enregistrer le fichier " & LocalPath & ".", MsgBoxStyle.Critical, "Erreur de sauvegarde")
+            Return False
+        End Try
+
+    End Function
+
+End Class
