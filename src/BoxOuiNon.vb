@@ -46,5 +46,13 @@ Partial Public Class BoxOuiNon
 
     End Sub
 
+    ''' <summary>
+    ''' Closes the box on its own thread and forgets it, so the next box waits for its own form.
+    ''' </summary>
+    Private Sub CloseSplash()
+        splash.Invoke(New EventHandler(AddressOf splash.KillMe))
+        splash = Nothing
+    End Sub
+
     
 End Class

@@ -106,6 +106,9 @@ Partial Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lockmouse(True)
+        ' The form covers the screen, as a top-level form does on the device.
+        Me.Location = Screen.PrimaryScreen.WorkingArea.Location
+        Me.ClientSize = Screen.PrimaryScreen.WorkingArea.Size
         Dim a As New init
         a = Nothing
 
@@ -294,7 +297,7 @@ Partial Public Class Form1
                 Dim fi As New FileInfo(cheminCourant & "\generated\" & NomEcran & Lparam1 & Lparam2 & ".png")
                 If fi.Exists Then
                     debugme(fi.FullName & " existe")
-                    Dim bmp As New Bitmap(fi.FullName)
+                    Dim bmp As New Bitmap(fi.FullName.Replace("\"c, Path.DirectorySeparatorChar))
                     Dim gCible As Graphics = Graphics.FromImage(LeBitmapCible)
                     gCible.DrawImage(bmp, 0, 0)
                     gCible.Dispose()

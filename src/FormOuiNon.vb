@@ -17,6 +17,39 @@ Public Class FormOuiNon
     Private rectOK As Rectangle
     Private _Mode As String
 
+    ''' <summary>
+    ''' Builds the box: the question on top, then NO and YES for "ouinon", or OK for "erreur". The
+    ''' button rectangles are relative to the box.
+    ''' </summary>
+    Public Sub New(ByVal question As String, ByVal mode As String)
+        InitializeComponent()
+        _Mode = mode
+        ' The form covers the screen, as a maximized form does on the device.
+        Me.Bounds = Screen.PrimaryScreen.Bounds
+        BMPmain = New Bitmap(440, 240)
+        Dim gx As Graphics = Graphics.FromImage(BMPmain)
+        gx.Clear(Color.White)
+        gx.DrawRectangle(New Pen(Color.Gray, 2), 1, 1, 437, 237)
+        DrawTxt(gx, 10, 15, question, Color.Black, 8, FontStyle.Regular, StringAlignment.Center, 420, 140)
+        If mode = "ouinon" Then
+            rectNo = New Rectangle(10, 170, 205, 55)
+            rectYes = New Rectangle(225, 170, 205, 55)
+            DrawBouton(gx, rectNo, "NON", Color.Red)
+            DrawBouton(gx, rectYes, "OUI", Color.Green)
+        Else
+            rectOK = New Rectangle(117, 170, 205, 55)
+            DrawBouton(gx, rectOK, "OK", Color.Green)
+        End If
+        gx.Dispose()
+        AddHandler Me.Load, AddressOf SplashForm_Load
+        AddHandler Me.MouseUp, AddressOf SplashForm_MouseUp
+    End Sub
+
+    Private Sub DrawBouton(ByVal gx As Graphics, ByVal r As Rectangle, ByVal texte As String, ByVal couleur As Color)
+        gx.FillRectangle(New SolidBrush(couleur), r)
+        DrawTxt(gx, r.X, r.Y, texte, Color.White, 10, FontStyle.Bold, StringAlignment.Center, r.Width, r.Height)
+    End Sub
+
     Private Sub SplashForm_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Set the display text.
         Me.Text = ""

@@ -118,13 +118,13 @@ Public Class Xgps
             For i = 1 To LesSats.Length - 1
                 G.FillEllipse(New SolidBrush(IIf(LesSats(i).IsOn, Color.Green, Color.Red)), _
                                 New Rectangle(84 + (LesSats(i).Elevation / ElevationMax * 57 * Math.Cos(LesSats(i).Azimuth)), 84 - (LesSats(i).Elevation / ElevationMax * 57 * Math.Sin(LesSats(i).Azimuth)), 8, 8))
-                G.DrawEllipse(New Pen(IIf(LesSats(i).IsOn, Color.DarkGreen, Color.DarkRed)), _
+                G.DrawEllipse(New Pen(CType(IIf(LesSats(i).IsOn, Color.DarkGreen, Color.DarkRed), Color)), _
                                 New Rectangle(84 + (LesSats(i).Elevation / ElevationMax * 57 * Math.Cos(LesSats(i).Azimuth)), 84 - (LesSats(i).Elevation / ElevationMax * 57 * Math.Sin(LesSats(i).Azimuth)), 8, 8))
 
                 dessin.DrawTxt(G, 175, 8 + ((i - 1) * 13), LesSats(i).ID, Color.Gray, 5)
                 G.FillRectangle(New SolidBrush(Color.Gray), 194, 14 + ((i - 1) * 13), 90, 5)
                 ' The grey bar is 90 px, so strength 100 fills it and 50 draws 45 px.
-                G.FillRectangle(New SolidBrush(Color.DarkCyan), 194, 14 + ((i - 1) * 13), 0.9 * LesSats(i).SignalStrength, 5)
+                G.FillRectangle(New SolidBrush(Color.DarkCyan), 194, 14 + ((i - 1) * 13), CInt(0.9 * LesSats(i).SignalStrength), 5)
             Next
             ' Pads the list to 12 rows of 13 px. With no satellite (Length 1) all 12 rows are
             ' "??"; past 12 satellites no padding is drawn.

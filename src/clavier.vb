@@ -164,6 +164,21 @@ Partial Public Class clavier
 
         GG.Dispose()
     End Sub
+    ''' <summary>
+    ''' Draws the key of row lig and column col in its 48x55 cell, released or pressed, with its
+    ''' character.
+    ''' </summary>
+    Private Sub drawTouche(ByVal G As Graphics, ByVal lig As Integer, ByVal col As Integer, ByVal OnOff As Boolean)
+        Dim X As Integer
+        Dim Lettre As String = Mid(Me.LeClavier(lig), col, 1)
+
+        ' touche1 holds the two states stacked like touche2: released on top, pressed below.
+        Dsource = New Rectangle(0, IIf(OnOff, Me._BMPtouche1.Height / 2, 0), Me._BMPtouche1.Width, Me._BMPtouche1.Height / 2)
+        Ddest = New Rectangle((col - 1) * 48, Yclavier + (lig - 1) * 55 + 4, Me._BMPtouche1.Width, Me._BMPtouche1.Height / 2)
+        X = G.MeasureString(Lettre, Me.F).Width
+        G.DrawImage(Me._BMPtouche1, Ddest, Dsource, GraphicsUnit.Pixel)
+        G.DrawString(Lettre, Me.F, New SolidBrush(Color.White), (col - 1) * 48 + 24 - X / 2, Yclavier + (lig - 1) * 55 + 8)
+    End Sub
     Private Sub drawSpace(ByVal G As Graphics, ByVal OnOff As Boolean)
         Dim X As Integer, Y As Integer
         Dim Dsource As Rectangle

@@ -74,7 +74,7 @@ Public Class config
         For Each racine In Listenoeud
             For Each node2 In racine
                 If node2.Name = champ Then
-                    node2.Attributes.Item(attribut).Value = Valeur
+                    node2.Attributes(attribut).Value = Valeur
                 End If
             Next
         Next

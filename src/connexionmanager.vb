@@ -4,6 +4,7 @@ Imports System.Runtime.InteropServices
 
 
 Public Class connexionmanager
+  <StructLayout(LayoutKind.Sequential)> _
   Private Class ConnectionInfo
     Public cbSize As Integer
     Public dwParams As Integer
@@ -97,6 +98,23 @@ Public Class connexionmanager
     End If
     
   End Sub
+
+  ''' <summary>
+  ''' Asks the connection manager for a connection to the internet and waits for it; True once
+  ''' connected.
+  ''' </summary>
+  Public Shared Function Connect() As Boolean
+    Dim info As New ConnectionInfo
+    Dim connection As IntPtr
+    Dim Status As Integer
+    debugme("try to connect")
+    ' CONNMGR_PARAM_GUIDDESTNET: guidDestNet holds IID_DestNetInternet.
+    info.dwParams = 1
+    info.guidDestNet = New Guid("436EF144-B4FB-4863-A041-8F905A62C572")
+    If ConnMgrEstablishConnectionSync(info, connection, 30000, Status) <> 0 Then Return False
+    ' CONNMGR_STATUS_CONNECTED
+    Return Status = &H10
+  End Function
 
   Public Shared Function IsConnected() As Boolean
     Try

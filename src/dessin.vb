@@ -46,6 +46,12 @@ Module dessin
         Police = Nothing
     End Sub
     ''' <summary>
+    ''' A line of plain white text at X,Y.
+    ''' </summary>
+    Public Sub DrawTxt(ByVal Cible As Graphics, ByVal X As Integer, ByVal Y As Integer, ByVal Texte As String)
+        DrawTxt(Cible, X, Y, Texte, Color.White, 7)
+    End Sub
+    ''' <summary>
     ''' Draws a left cap, a row of 35 px middle tiles and a right cap. Largeur 480 gives a loop
     ''' limit of 410 / 35 ≈ 11.7, rounded to 12 tiles covering 35 to 455, and the right cap at 445
     ''' overlaps the last tile. With the default Largeur 0 the loop does not run and the right cap

@@ -1503,6 +1503,48 @@ Public Class ecrans
 
     End If
   End Sub
+  ''' <summary>
+  ''' Tide table of port Lparam1 from xml\portN.xml: a root with the attribute port holding one
+  ''' maree element per high or low water (date, heure, hauteur in metres, type "haute" or
+  ''' "basse", coef), in time order. Each day gets a heading line.
+  ''' </summary>
+  Public Sub marees()
+    Dim G As Graphics
+    G = Graphics.FromImage(BMP)
+    G.Clear(CouleurFond)
+    Dim xml As New xmlfile
+    If xml.load("\xml\port" & Lparam1 & ".xml") Then
+      Dim XMLf1 As XmlDocument = CType(xml.getxml, XmlDocument)
+      DrawTitre(G, 0, 0, 480, GetAttribut(XMLf1.DocumentElement, "port"))
+      Dim Y As Integer = 40
+      Dim jour As String = ""
+      For Each noeud As XmlNode In XMLf1.DocumentElement.GetElementsByTagName("maree")
+        If GetAttribut(noeud, "date") <> jour Then
+          jour = GetAttribut(noeud, "date")
+          Dim LeJour As Date = CDate(jour)
+          DrawTxt(G, 10, Y + 6, pocketwindV4.langage.JourSemaine(LeJour) & " " & LeJour.Day & " " & pocketwindV4.langage.MoisAnnee(LeJour), Color.Orange, 8, FontStyle.Bold, StringAlignment.Near, 460, 30)
+          Y += 38
+        End If
+        ' High water is marked with a rising arrow and low water with a falling one.
+        If GetAttribut(noeud, "type") = "haute" Then
+          DrawTxt(G, 30, Y, "↑ " & GetAttribut(noeud, "heure"), Color.LightBlue, 8, FontStyle.Bold, StringAlignment.Near, 150, 28)
+        Else
+          DrawTxt(G, 30, Y, "↓ " & GetAttribut(noeud, "heure"), Color.SteelBlue, 8, FontStyle.Bold, StringAlignment.Near, 150, 28)
+        End If
+        DrawTxt(G, 180, Y, GetAttribut(noeud, "hauteur") & " m", Color.White, 8, FontStyle.Regular, StringAlignment.Near, 140, 28)
+        If GetAttribut(noeud, "coef") <> "" Then DrawTxt(G, 320, Y, "coef " & GetAttribut(noeud, "coef"), Color.LightGray, 7, FontStyle.Regular, StringAlignment.Near, 150, 28)
+        Y += 28
+      Next
+      G.Dispose()
+      SaveMe()
+    Else
+      DrawTxt(G, 0, 100, pocketwindV4.langage.TXT(43), Color.Red, 8)
+      DrawTxt(G, 0, 130, pocketwindV4.langage.TXT(44))
+      DrawTxt(G, 0, 160, pocketwindV4.langage.TXT(45))
+      DrawTxt(G, 0, 190, pocketwindV4.langage.TXT(46))
+      G.Dispose()
+    End If
+  End Sub
   Public Sub noscreen(ByVal Existe As Boolean)
     Dim G As Graphics
     G = Graphics.FromImage(BMP)
@@ -1819,7 +1861,7 @@ Public Class ecrans
   ''' </summary>
   Private Sub SaveMe()
 
-    BMP.Save(cheminCourant & "\generated\" & lecran & Lparam1 & Lparam2 & ".png", ImageFormat.Png)
+    BMP.Save((cheminCourant & "\generated\" & lecran & Lparam1 & Lparam2 & ".png").Replace("\"c, IO.Path.DirectorySeparatorChar), ImageFormat.Png)
 
   End Sub
 

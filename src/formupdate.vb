@@ -47,9 +47,9 @@ Public Class formupdate
             .fini = False
             .Files.Clear()
             .LocalDirectory = cheminCourant & "\config\"
-            .Files.Add(New FileDownloader.FileInfo(ServeurHTML(Configuration.serveur) & "getpays.aspx?langue=" & Langue, "pays" & Configuration.serveur & ".xml"))
-            .Files.Add(New FileDownloader.FileInfo(ServeurHTML(Configuration.serveur) & "getsatellites.aspx?langue=" & Langue, "satellites" & Configuration.serveur & ".xml"))
-            .Files.Add(New FileDownloader.FileInfo(ServeurHTML(Configuration.serveur) & "getwebcams.aspx?langue=" & Langue, "webcams" & Configuration.serveur & ".xml"))
+            .Files.Add(New FileDownloader.FileInfo(ServeurHTML(Configuration.serveur) & "getpays.aspx?langue=" & Langue, "pays" & LangageCourant & ".xml"))
+            .Files.Add(New FileDownloader.FileInfo(ServeurHTML(Configuration.serveur) & "getsatellites.aspx?langue=" & Langue, "satellites" & LangageCourant & ".xml"))
+            .Files.Add(New FileDownloader.FileInfo(ServeurHTML(Configuration.serveur) & "getwebcams.aspx?langue=" & Langue, "webcams" & LangageCourant & ".xml"))
             .Files.Add(New FileDownloader.FileInfo(ServeurHTML(Configuration.serveur) & "getversion.aspx?version=" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString, "version.txt"))
             .Start()
         End With
@@ -95,9 +95,7 @@ Public Class formupdate
                 Bcheck.Enabled = True
             End If
         Else
-            System.Diagnostics.Process.Start( _
-            System.IO.Path.GetDirectoryName( _
-             System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) & "\pocketwind4.cab", "")
+            System.Diagnostics.Process.Start((cheminCourant & "\pocketwind4.cab").Replace("\"c, IO.Path.DirectorySeparatorChar), "")
             Application.Exit()
         End If
 

@@ -55,6 +55,42 @@ Partial Public Class menus
     End Sub
 
     ''' <summary>
+    ''' Reads config\menus.xml. Ligne 0 of each menu holds its title; every other ligne is one
+    ''' entry, drawn as a box with its label on pages 1 to 4 and recorded as a zone leading to its
+    ''' screen. Each page is saved as generated\menuN.png, the picture ScreenPredraw shows for it.
+    ''' </summary>
+    Private Sub Init()
+        Dim xmldoc As New XmlDocument
+        Dim langue As String = Choose(LangageCourant, "FR", "US", "ES", "DE")
+        xmldoc.Load(cheminCourant & "\config\menus.xml")
+        For N As Integer = 0 To NBmenus - 1
+            BMP(N).titre = GetXMLvalue(xmldoc, N, 0, "", "titre/" & langue)
+            If N > 0 Then
+                BMP(N).BMP = New Bitmap(480, 800)
+                Dim G As Graphics = Graphics.FromImage(BMP(N).BMP)
+                G.Clear(CouleurFond)
+                DrawTitre(G, 0, 0, 480, BMP(N).titre)
+                Dim L As Integer = 1
+                While GetXMLvalue(xmldoc, N, L, "", "ecran") <> ""
+                    Dim Zone As New ZoneClickable
+                    Zone.Menu = N
+                    Zone.zone = New Rectangle(20, 50 + (L - 1) * 110, 440, 100)
+                    Zone.ecran = GetXMLvalue(xmldoc, N, L, "", "ecran")
+                    Zone.Param = GetXMLvalue(xmldoc, N, L, "", "param")
+                    Zone.SlideSens = "3"
+                    Zone.Mode = GetXMLvalue(xmldoc, N, L, "", "mode")
+                    DrawBox("box", G, Zone.zone.X, Zone.zone.Y, Zone.zone.Width, Zone.zone.Height)
+                    DrawTxt(G, Zone.zone.X, Zone.zone.Y, GetXMLvalue(xmldoc, N, L, "", "titre/" & langue), Color.White, 12, FontStyle.Bold, StringAlignment.Center, Zone.zone.Width, Zone.zone.Height)
+                    ZonesClick.Add(Zone)
+                    L += 1
+                End While
+                G.Dispose()
+                BMP(N).BMP.Save((cheminCourant & "\generated\menu" & N & ".png").Replace("\"c, IO.Path.DirectorySeparatorChar), Imaging.ImageFormat.Png)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Returns "" when the node is missing or the query fails. MENU and LIG are inserted without
     ''' quotes, so they must be numbers. Commas are turned into dots.
     ''' </summary>

@@ -127,7 +127,7 @@ Module moduleglobal
     Public ScreenHeight As Integer = Screen.PrimaryScreen.WorkingArea.Height
     Public ScreenScale As Single = Screen.PrimaryScreen.WorkingArea.Width / 480
     Public LangageCourant As Integer = 0
-    Public cheminCourant As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+    Public cheminCourant As String = Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath)
     ''' <summary>
     ''' Shared by every stretched piece in DrawBox, so a change here affects all boxes.
     ''' </summary>

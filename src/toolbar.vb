@@ -31,11 +31,34 @@ Public Class toolbar
     ''' <summary>
     ''' A value of 5 means the sliding tab menu. Any other value is the number of buttons.
     ''' </summary>
-    Public ReadOnly Property Mode() As Integer
+    Public Property Mode() As Integer
         Get
             Return NBcases
         End Get
+        Set(ByVal value As Integer)
+            NBcases = value
+            Draw()
+        End Set
     End Property
+
+    ''' <summary>
+    ''' Builds the bar across the bottom of the form, 80 px high at scale 1, with NbCases as its
+    ''' first mode and room for three buttons.
+    ''' </summary>
+    Public Sub New(ByVal NbCases As Integer)
+        BMPfond = Skin.getskin("toolbar")
+        ' The background is the top 80 rows of the skin; the highlight tiles start at row 240.
+        Srect = New Rectangle(0, 0, BMPfond.Width, 80)
+        ReDim Boutons(3)
+        NBcases = NbCases
+        Me.Dock = DockStyle.Bottom
+        Me.Height = CInt(80 * ScreenScale)
+        BMP = New Bitmap(ScreenWidth, Me.Height)
+        AddHandler Me.Paint, AddressOf C_Paint
+        AddHandler Me.MouseDown, AddressOf C_MouseDown
+        AddHandler Me.MouseUp, AddressOf C_MouseUp
+        AddHandler Me.MouseMove, AddressOf C_MouseMove
+    End Sub
 
     Sub SetBouton(ByVal Numero As Integer, ByVal Texte As String, ByVal Taille As Integer)
         Boutons(Numero).Texte = Texte

@@ -78,7 +78,7 @@ Public Class zoom
     ''' at the bottom.
     ''' </summary>
     Public Sub New()
-        _BMP = New Bitmap(cheminCourant & "\images\photo.jpg")
+        _BMP = New Bitmap((cheminCourant & "\images\photo.jpg").Replace("\"c, IO.Path.DirectorySeparatorChar))
         If _BMP.Width > ScreenWidth Then
             ' Example: a 960 px photo on a 480 px screen gives 0.5, and that level becomes the
             ' zoom-out limit.
