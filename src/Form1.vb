@@ -1139,6 +1139,8 @@ Partial Public Class Form1
         If mouselocked Then
             Exit Sub
         End If
+        ' A touch screen only reports moves while touched; a mouse also moves with no button down.
+        If e.Button = MouseButtons.None Then Exit Sub
         ' While no language has been chosen (LangageCourant = 0), dragging is ignored, so the
         ' language screen can only be left by tapping.
         If LangageCourant = 0 Then

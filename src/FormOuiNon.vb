@@ -25,6 +25,7 @@ Public Class FormOuiNon
         InitializeComponent()
         _Mode = mode
         ' The form covers the screen, as a maximized form does on the device.
+        Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
         Me.Bounds = Screen.PrimaryScreen.Bounds
         BMPmain = New Bitmap(440, 240)
         Dim gx As Graphics = Graphics.FromImage(BMPmain)

@@ -42,15 +42,15 @@ Public Class toolbar
     End Property
 
     ''' <summary>
-    ''' Builds the bar across the bottom of the form, 80 px high at scale 1, with NbCases as its
+    ''' Builds the bar across the bottom of the form, 80 px high at scale 1, with ModeInitial as its
     ''' first mode and room for three buttons.
     ''' </summary>
-    Public Sub New(ByVal NbCases As Integer)
+    Public Sub New(ByVal ModeInitial As Integer)
         BMPfond = Skin.getskin("toolbar")
         ' The background is the top 80 rows of the skin; the highlight tiles start at row 240.
         Srect = New Rectangle(0, 0, BMPfond.Width, 80)
         ReDim Boutons(3)
-        NBcases = NbCases
+        NBcases = ModeInitial
         Me.Dock = DockStyle.Bottom
         Me.Height = CInt(80 * ScreenScale)
         BMP = New Bitmap(ScreenWidth, Me.Height)
@@ -164,6 +164,8 @@ Public Class toolbar
 
     Private Sub C_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If mouselocked Then Exit Sub
+        ' As on the form, only a move with the finger down counts.
+        If e.Button = MouseButtons.None Then Exit Sub
 
         Select Case NBcases
             Case 5
