@@ -4,7 +4,7 @@ Public Class DemarrageTests
 
     <Fact>
     Sub UnDossierNeufRecoitSaConfigEtLEcranDesLanguesChoisitLaLangue()
-        Dim d As String = Dossier()
+        Dim d As String = Dossier(False)
         Dim a As New init
         Assert.Null(UserDevice)
         Assert.True(File.Exists(Path.Combine(d, "config", "config.xml")))

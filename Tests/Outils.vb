@@ -12,9 +12,10 @@ Module Outils
     Private Serveur As Process
 
     ''' <summary>
-    ''' A new empty application folder holding the config files the program ships, made current.
+    ''' A new empty application folder holding the config files the program ships, made current,
+    ''' then set up by init as each start does.
     ''' </summary>
-    Function Dossier() As String
+    Function Dossier(Optional ByVal demarre As Boolean = True) As String
         Dim d As String = Path.Combine(Path.GetTempPath(), "pocketwind-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(d, "config"))
         For Each f As String In Directory.GetFiles(Path.Combine(Origine, "config"), "*.xml")
@@ -24,6 +25,9 @@ Module Outils
             Directory.CreateDirectory(Path.Combine(d, s))
         Next
         cheminCourant = d
+        If demarre Then
+            Dim a As New init
+        End If
         Return d
     End Function
 
@@ -54,7 +58,8 @@ Module Outils
             Dim exe As String = Path.GetFullPath(Path.Combine(Origine, "..", "..", "..", "stubs", "server", "bin", "Debug", "ServerStub.exe"))
             Serveur = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Serveur.StandardOutput.ReadLine()
-            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Serveur.Kill()
+            ' The tests run in a domain of their own, unloaded when they end.
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Serveur.Kill()
             WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & port)
         End If
         Configuration.serveur = 1

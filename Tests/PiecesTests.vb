@@ -61,6 +61,7 @@ Public Class PiecesTests
     Sub LaBarreNeCliqueQueSurUnBoutonNommeEtChangeDeMenuAuGlisser()
         Dossier()
         Francais()
+        unlockmouse()
         Dim tb As New toolbar(5)
         Dim clics As New List(Of Integer), menus As New List(Of String)
         AddHandler tb.Clicked, Sub(n) clics.Add(n)

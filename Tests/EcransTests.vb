@@ -1,0 +1,161 @@
+Imports System.Xml
+
+''' <summary>
+''' The screens of each job, drawn from files fetched from the server stand-in with the program's
+''' own downloader (the licence stand-in refuses every download the screens start themselves).
+''' </summary>
+Public Class EcransTests
+
+    Private Function Genere(ByVal nom As String) As Boolean
+        Return File.Exists(Path.Combine(cheminCourant, "generated", nom & ".png"))
+    End Function
+
+    Private Function Ecran(ByVal nom As String, Optional ByVal p1 As String = "", Optional ByVal p2 As String = "") As ecrans
+        Return New ecrans(New Bitmap(480, 800), nom, p1, p2)
+    End Function
+
+    <Fact>
+    Sub LAccueilDeballeLesFavorisPuisLaVilleSeDessineEn5Jours24Et12Heures()
+        Dossier()
+        Francais()
+        AvecServeur()
+        Dim cfg As New config
+        cfg.UpdateFavori("1", "FRPA0001", "Paris")
+        cfg.UpdateFavori("4", "SPXX0081", "Tarifa")
+        Telecharge("getfavoris.aspx?codeville=FRPA0001&codeville=SPXX0081&", "xml", "favoris.xml")
+        Ecran("accueil").Accueil()
+        Assert.True(Genere("accueil"))
+        Dim paris As New XmlDocument
+        paris.Load(Path.Combine(cheminCourant, "xml", "FRPA0001.xml"))
+        Assert.Equal("Paris", paris.SelectSingleNode("/root/now/C").InnerText)
+        Assert.Equal(5, paris.SelectNodes("/root/jours").Count)
+        Assert.Equal(24, paris.SelectNodes("/root/heure").Count)
+
+        For Each duree As String In {"5", "24", "12"}
+            Ecran("ville", "FRPA0001", duree).ville()
+            Assert.True(Genere("villeFRPA0001" & duree))
+        Next
+        Telecharge("getweatherchannel.aspx?codeville=SPXX0081", "xml", "SPXX0081.xml")
+        Ecran("ville", "SPXX0081", "5").ville()
+        Dim historique As New XmlDocument
+        historique.Load(Path.Combine(cheminCourant, "config", "historique.xml"))
+        Assert.Equal("FRPA0001", historique.DocumentElement.FirstChild.Attributes("code").Value)
+        historique.Load(Path.Combine(cheminCourant, "config", "historiquew.xml"))
+        Assert.Equal("Tarifa", historique.DocumentElement.FirstChild.Attributes("ville").Value)
+    End Sub
+
+    <Fact>
+    Sub LAccueilPersonnaliseOffreLesCasesEtEnSupprimeUne()
+        Dossier()
+        Francais()
+        Dim cfg As New config
+        cfg.UpdateFavori("2", "FRBR0002", "Brest")
+        Z.Clear()
+        Ecran("accueilperso").AccueilPerso()
+        Assert.Equal(8, Z.ZonesClick.Count)
+        Assert.Equal("ajouter", Z(Z.GetCliked(100, 100)).Param2)
+        Assert.Equal("confirmer", Z(Z.GetCliked(300, 100)).Param2)
+        Z.Clear()
+        Ecran("accueilperso", "2", "supprimer").AccueilPerso()
+        Dim favoris As New XmlDocument
+        favoris.Load(Path.Combine(cheminCourant, "config", "favoris.xml"))
+        Assert.Equal("", favoris.SelectSingleNode("/root/favori[@numero=2]").Attributes("code").Value)
+        Assert.Equal("ajouter", Z(Z.GetCliked(300, 100)).Param2)
+    End Sub
+
+    <Fact>
+    Sub UnMetarEtSonTafSeDecodentEtEntrentDansLHistorique()
+        Dossier()
+        Francais()
+        AvecServeur()
+        Telecharge("getsinglemetar.aspx?code=LFML", "xml", "LFML.txt")
+        Telecharge("getsingletaf.aspx?code=LFML", "xml", "LFMLTAF.txt")
+        Dim m As New metar("LFML", "Marseille Provence@LFML")
+        Dim texte As String = CStr(m.MetarTaf)
+        Assert.Contains("Vent de secteur NO (320°)", texte)
+        Assert.Contains("Décodage TAF", texte)
+        Dim vue As New texte("LFML", texte, "Marseille Provence")
+        Assert.True(vue.BMP.Height > 300)
+        Dim historique As New XmlDocument
+        historique.Load(Path.Combine(cheminCourant, "config", "histometar.xml"))
+        Assert.Equal("Marseille Provence", historique.DocumentElement.FirstChild.Attributes("ville").Value)
+    End Sub
+
+    <Fact>
+    Sub LeBulletinMarinDefileEtChangeDeTaille()
+        Dossier()
+        Francais()
+        AvecServeur()
+        Telecharge("getbulletin.aspx?zone=1330", "xml", "1330.txt")
+        Dim vue As New texte("1330", "", "Cap de la Hague - Penmarc'h")
+        Assert.Equal(40, vue.Y)
+        Dim hauteur As Integer = vue.BMP.Height
+        vue.ZoomLevel = 1
+        Assert.True(vue.BMP.Height > hauteur)
+        Dim tics As Integer = 0
+        AddHandler vue.OnTimer, Sub() tics += 1
+        vue.Vitesse = -20
+        vue.slide(True)
+        Assert.True(Attendre(Function() tics > 0))
+        Assert.True(vue.Y < 40)
+        vue.dispose()
+    End Sub
+
+    <Fact>
+    Sub LesAeroportsSeDessinentParCarteRegionEtClassement()
+        Dossier()
+        Francais()
+        Ecran("airfrance").airfrance()
+        Assert.False(Genere("airfrance"))
+        AvecServeur()
+        Telecharge("airfrance.aspx", "xml", "airfrance.xml")
+        Ecran("airfrance").airfrance()
+        Assert.True(Genere("airfrance"))
+        Ecran("airregion", "5").airregion()
+        Assert.True(Genere("airregion5"))
+        Ecran("airhpvent").airhpvent()
+        Ecran("airhpfroid").airhpfroid()
+        Assert.True(Genere("airhpvent") And Genere("airhpfroid"))
+    End Sub
+
+    <Fact>
+    Sub LesCartesMeteoFranceSeDessinentPourChaqueJour()
+        Dossier()
+        Francais()
+        AvecServeur()
+        Telecharge("getmeteofrance.aspx", "xml", "meteofrance.xml")
+        For Each jour As String In {"0", "4"}
+            Ecran("meteofrance", jour).meteofrance()
+            Ecran("meteofrancetemp", jour).meteofrancetemp()
+            Assert.True(Genere("meteofrance" & jour) And Genere("meteofrancetemp" & jour))
+        Next
+    End Sub
+
+    <Fact>
+    Sub LaTableDesMareesSeDessineDepuisLeFichierDuPort()
+        Dossier()
+        Francais()
+        Ecran("marees", "1").marees()
+        Assert.False(Genere("marees1"))
+        AvecServeur()
+        Telecharge("getmaree.aspx?numport=1", "xml", "port1.xml")
+        Ecran("marees", "1").marees()
+        Assert.True(Genere("marees1"))
+    End Sub
+
+    <Fact>
+    Sub LaPhotoSatelliteSAjusteALEcranEtZoome()
+        Dossier()
+        Francais()
+        AvecServeur()
+        Telecharge("capturetojpg.aspx?url=" & URLEncode("http://sat.example/noaa/atlantic.jpg"), "images", "photo.jpg")
+        Dim photo As New zoom
+        Assert.Equal(640, photo.Width)
+        Assert.Equal(0.75, photo.ZoomLevel, 3)
+        photo.SetZoom(-1)
+        Assert.Equal(0.75, photo.ZoomLevel, 3)
+        photo.SetZoom(1)
+        Assert.Equal(0.95, photo.ZoomLevel, 3)
+        photo.dispose()
+    End Sub
+End Class
