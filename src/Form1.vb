@@ -1328,7 +1328,11 @@ Partial Public Class Form1
             Else
                 Dim erreur As New BoxOuiNon(langage.TXT(59), "erreur")
                 ' Even when the connection or licence is refused, the screen callback still runs,
-                ' so the screen is drawn from whatever files are already cached.
+                ' so the screen is drawn from whatever files are already cached. The photo view has
+                ' no callback: it shows the picture already there, or goes back when there is none.
+                If ModeTravail = "Z" Then
+                    If File.Exists(cheminCourant & "\images\photo.jpg") Then downloader_Completed() Else RestoreAccueil()
+                End If
                 If CallBack IsNot Nothing Then CallBack.Invoke()
                 ReDraw("okdownload = false")
             End If

@@ -129,9 +129,10 @@ Public Class FormConfig
 
     ''' <summary>
     ''' This handles Activated, not Load, so it runs each time the form regains focus. Any unsaved
-    ''' change in the controls is then overwritten with the values from the file.
+    ''' change in the controls is then overwritten with the values from the file. Shown too: a
+    ''' screen with no window manager never activates a window.
     ''' </summary>
-    Private Sub FormConfig_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub FormConfig_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
         ' on charge les valeurs depuis le fichier de configuration
         Application.DoEvents()
         ' This resets the "Sauvegarde" title set by MenuValider_Click.

@@ -26,6 +26,7 @@ Public Class FormOuiNon
         _Mode = mode
         ' The form covers the screen, as a maximized form does on the device.
         Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
+        Me.StartPosition = FormStartPosition.Manual
         Me.Bounds = Screen.PrimaryScreen.Bounds
         BMPmain = New Bitmap(440, 240)
         Dim gx As Graphics = Graphics.FromImage(BMPmain)
