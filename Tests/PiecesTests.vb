@@ -58,6 +58,21 @@ Public Class PiecesTests
     End Sub
 
     <Fact>
+    Sub LeChoixDUneVilleDuMondeLitLesPaysDansLaLangueCourante()
+        Dossier()
+        Francais()
+        LangageCourant = 4
+        Dim f As Form1 = pocketwindV4.My.MyProject.Forms.Form1
+        f.TB = New toolbar(5)
+        f.ScreenPredraw(New Bitmap(480, 800), "choixvilleworld", "", "", "", "L")
+        f.Phase = 1
+        f.ScreenSuite()
+        Assert.Equal({"Europa", "Afrika"}, Z.ZonesClick.Cast(Of zones.ZoneClickable)().Select(Function(zone) zone.Param2))
+        Assert.Equal(2, f.Phase)
+        LangageCourant = 1
+    End Sub
+
+    <Fact>
     Sub LaBarreNeCliqueQueSurUnBoutonNommeEtChangeDeMenuAuGlisser()
         Dossier()
         Francais()

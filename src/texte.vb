@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Scrolling text view of the METAR and bulletin screens, drawn into one bitmap 470 px wide. Y is
 ''' the screen row where row 0 of the bitmap shows, under the 40 px title; it scrolls like liste.
