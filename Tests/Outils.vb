@@ -16,10 +16,6 @@ Module Outils
     ''' then set up by init as each start does.
     ''' </summary>
     Function Dossier(Optional ByVal demarre As Boolean = True) As String
-        ' The program leaves Graphics to the finalizer; libgdiplus must not free them while a test
-        ' draws, so the previous test's are freed now.
-        GC.Collect()
-        GC.WaitForPendingFinalizers()
         Dim d As String = Path.Combine(Path.GetTempPath(), "pocketwind-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(d, "config"))
         For Each f As String In Directory.GetFiles(Path.Combine(Origine, "config"), "*.xml")

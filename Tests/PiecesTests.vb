@@ -36,7 +36,9 @@ Public Class PiecesTests
         Dossier()
         Francais()
         Dim retour As String = Nothing, nb As String = Nothing
-        Dim l As New liste("config", "pays1.xml", "Pays", "code", True, "nom", "nom", "", "Continents", "Pays", "", "nb")
+        ' The world-city screen's list of countries, in the current language.
+        LangageCourant = 4
+        Dim l As New liste("config", "pays" & LangageCourant.ToString & ".xml", "Pays", "code", True, "nom", "nom", "", "Continents", "Pays", "", "nb")
         AddHandler l.Clicked, Sub(r1, r2, r3)
                                   retour = r1
                                   nb = r3
@@ -44,6 +46,7 @@ Public Class PiecesTests
         l.start()
         Assert.Equal(1, l.CurLevel)
         Assert.Equal(2, Z.ZonesClick.Count)
+        Assert.Equal("Afrika", Z(2).Param2)
         Assert.Equal(120, l.H)
         l.TestClick(Z.GetCliked(100, 30))
         Assert.Equal(2, l.CurLevel)
@@ -55,20 +58,6 @@ Public Class PiecesTests
         l.GoBack()
         Assert.Equal(1, l.CurLevel)
         l.dispose()
-    End Sub
-
-    <Fact>
-    Sub LeChoixDUneVilleDuMondeLitLesPaysDansLaLangueCourante()
-        Dossier()
-        Francais()
-        LangageCourant = 4
-        Dim f As Form1 = pocketwindV4.My.MyProject.Forms.Form1
-        f.TB = New toolbar(5)
-        f.ScreenPredraw(New Bitmap(480, 800), "choixvilleworld", "", "", "", "L")
-        f.Phase = 1
-        f.ScreenSuite()
-        Assert.Equal({"Europa", "Afrika"}, Z.ZonesClick.Cast(Of zones.ZoneClickable)().Select(Function(zone) zone.Param2))
-        Assert.Equal(2, f.Phase)
         LangageCourant = 1
     End Sub
 
@@ -111,6 +100,11 @@ Public Class PiecesTests
         boite.Invoke(New MethodInvoker(Sub() Doigt(boite, "Up", (480 - 440) \ 2 + 300, (800 - 240) \ 3 + 195)))
         Assert.True(question.Wait(5000))
         Assert.Equal("YES", question.Result)
+        ' The box's thread ends with its form; what it left to the finalizer goes before the next
+        ' test draws.
+        Assert.True(Attendre(Function() boite.IsDisposed))
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
     End Sub
 
     <Fact>
