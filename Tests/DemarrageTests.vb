@@ -50,17 +50,13 @@ Public Class DemarrageTests
     End Sub
 
     ''' <summary>
-    ''' Loads one language in a domain of its own, since the program keeps the first one it loads.
+    ''' Empties the strings, as a new start of the program finds them.
     ''' </summary>
-    Public Class Chargeur
-        Inherits MarshalByRefObject
-        Public Function Textes(ByVal dossier As String, ByVal langue As Integer) As String()
-            cheminCourant = dossier
-            LangageCourant = langue
-            langage.initlangage()
-            Return {langage.TXT(14), langage.TXT(59), langage.BTXT(9), langage.ETXT(4), langage.CTXT(15), langage.TXT(26)}
-        End Function
-    End Class
+    Private Sub Vider()
+        For Each liste As String In {"textes", "Boutons", "Erreurs", "Configs"}
+            CType(GetType(FileDownloader).Assembly.GetType("pocketwindV4.langage").GetField(liste, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ArrayList).Clear()
+        Next
+    End Sub
 
     <Theory>
     <InlineData(1, "Quitter PocketWind ?", " nds")>
@@ -68,15 +64,17 @@ Public Class DemarrageTests
     <InlineData(3, "¿Salir de PocketWind?", " nd")>
     <InlineData(4, "PocketWind beenden?", " kn")>
     Sub ChaqueLangueDonneSesTextesAuxNumerosQueLeCodeLit(ByVal langue As Integer, ByVal quitter As String, ByVal noeuds As String)
-        Dim domaine As AppDomain = AppDomain.CreateDomain("langue" & langue, Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Dossier(False)
+        Vider()
         Try
-            Dim c As Chargeur = CType(domaine.CreateInstanceAndUnwrap(GetType(Chargeur).Assembly.FullName, GetType(Chargeur).FullName), Chargeur)
-            Dim t() As String = c.Textes(AppDomain.CurrentDomain.BaseDirectory, langue)
-            Assert.Equal(quitter, t(0))
-            Assert.Equal(noeuds, t(5))
-            Assert.All(t, Sub(s) Assert.False(String.IsNullOrEmpty(s)))
+            LangageCourant = langue
+            langage.initlangage()
+            Assert.Equal(quitter, langage.TXT(14))
+            Assert.Equal(noeuds, langage.TXT(26))
+            Assert.All({langage.TXT(59), langage.BTXT(9), langage.ETXT(4), langage.CTXT(15)}, Sub(t) Assert.False(String.IsNullOrEmpty(t)))
+            Assert.Throws(Of ArgumentOutOfRangeException)(Function() langage.TXT(60))
         Finally
-            AppDomain.Unload(domaine)
+            Vider()
         End Try
     End Sub
 End Class
