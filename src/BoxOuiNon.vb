@@ -22,6 +22,10 @@ Partial Public Class BoxOuiNon
 
         question = LaQuestion
         mode = LeMode
+        ' The touch that asked the question may still hold the mouse; the box must get it.
+        For Each f As Form In Application.OpenForms
+            LibereSouris(f)
+        Next
         ' The form runs its own message loop on a separate thread, so this constructor can block
         ' until the user answers.
         Dim newThread As Thread = New Thread(New ThreadStart(AddressOf go))
@@ -44,6 +48,13 @@ Partial Public Class BoxOuiNon
         Application.Run(splash)
 
 
+    End Sub
+
+    Private Sub LibereSouris(ByVal c As Control)
+        c.Capture = False
+        For Each enfant As Control In c.Controls
+            LibereSouris(enfant)
+        Next
     End Sub
 
     ''' <summary>
