@@ -97,8 +97,4 @@ Module Outils
         End While
         Return condition()
     End Function
-
-    Function Champ(ByVal o As Object, ByVal nom As String) As Object
-        Return o.GetType().GetField(nom, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(o)
-    End Function
 End Module

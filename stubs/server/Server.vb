@@ -173,8 +173,8 @@ Module Serveur
     End Class
 
     Function Tendance(ByVal jour As Integer) As String()
-        Dim lignes As List(Of String()) = Serveur.Lignes("tendances.txt")
-        Return lignes(Math.Min(Math.Max(jour, 0), lignes.Count - 1))
+        Dim jours As List(Of String()) = Lignes("tendances.txt")
+        Return jours(Math.Min(Math.Max(jour, 0), jours.Count - 1))
     End Function
 
     ''' <summary>
