@@ -95,7 +95,8 @@ Public Class formupdate
                 Bcheck.Enabled = True
             End If
         Else
-            System.Diagnostics.Process.Start((cheminCourant & "\pocketwind4.cab").Replace("\"c, IO.Path.DirectorySeparatorChar), "")
+            ' The system's opener (xdg-open on this host) hands the .cab to its installer.
+            System.Diagnostics.Process.Start("xdg-open", """" & (cheminCourant & "\pocketwind4.cab").Replace("\"c, IO.Path.DirectorySeparatorChar) & """")
             Application.Exit()
         End If
 
