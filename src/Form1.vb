@@ -202,7 +202,7 @@ Partial Public Class Form1
                     Catch ex As Exception
                     End Try
                     g.DrawRectangle(New Pen(Color.Black, 2), CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
-                ElseIf LeTexte.BMP IsNot Nothing Then
+                ElseIf LeTexte IsNot Nothing AndAlso LeTexte.BMP IsNot Nothing Then
                     dessin.DrawTitre(g, 0, 0, 480, LeTexte.titre)
                     ' Text scrolls the same way under a 40 px title band. Row 40 - Y of the text
                     ' bitmap lands at screen row 40.
