@@ -45,22 +45,28 @@ Public Class EcransTests
     End Sub
 
     <Fact>
-    Sub LAccueilPersonnaliseOffreLesCasesEtEnSupprimeUne()
+    Sub UneVilleOuUnAeroportRevuRemonteEnTeteDeSonHistorique()
         Dossier()
         Francais()
-        Dim cfg As New config
-        cfg.UpdateFavori("2", "FRBR0002", "Brest")
-        Z.Clear()
-        Ecran("accueilperso").AccueilPerso()
-        Assert.Equal(8, Z.ZonesClick.Count)
-        Assert.Equal("ajouter", Z(Z.GetCliked(100, 100)).Param2)
-        Assert.Equal("confirmer", Z(Z.GetCliked(300, 100)).Param2)
-        Z.Clear()
-        Ecran("accueilperso", "2", "supprimer").AccueilPerso()
-        Dim favoris As New XmlDocument
-        favoris.Load(Path.Combine(cheminCourant, "config", "favoris.xml"))
-        Assert.Equal("", favoris.SelectSingleNode("/root/favori[@numero=2]").Attributes("code").Value)
-        Assert.Equal("ajouter", Z(Z.GetCliked(300, 100)).Param2)
+        AvecServeur()
+        Dim historique As New XmlDocument
+        For Each code As String In {"FRPA0001", "FRBR0002"}
+            Telecharge("getweatherchannel.aspx?codeville=" & code, "xml", code & ".xml")
+        Next
+        For Each code As String In {"FRPA0001", "FRBR0002", "FRPA0001"}
+            Ecran("ville", code, "5").ville()
+        Next
+        historique.Load(Path.Combine(cheminCourant, "config", "historique.xml"))
+        Assert.Equal({"FRPA0001", "FRBR0002"}, historique.DocumentElement.ChildNodes.Cast(Of XmlNode).Select(Function(n) n.Attributes("code").Value))
+        For Each code As String In {"LFML", "LFPG"}
+            Telecharge("getsinglemetar.aspx?code=" & code, "xml", code & ".txt")
+            Telecharge("getsingletaf.aspx?code=" & code, "xml", code & "TAF.txt")
+        Next
+        For Each code As String In {"LFML", "LFPG", "LFML"}
+            Dim aeroport As New metar(code, code)
+        Next
+        historique.Load(Path.Combine(cheminCourant, "config", "histometar.xml"))
+        Assert.Equal({"LFML", "LFPG"}, historique.DocumentElement.ChildNodes.Cast(Of XmlNode).Select(Function(n) n.Attributes("code").Value))
     End Sub
 
     <Fact>

@@ -18,12 +18,15 @@ Public Class ProgrammeTests
         Call New config().SaveConfig("internal", "langue", "numero", "1")
         AddHandler Application.ThreadException, AddressOf Erreur
         Forme = pocketwindV4.My.MyProject.Forms.Form1
+        LicStatut = -1
+        Task.Run(AddressOf Repondre)
         Forme.Show()
         Assert.True(Attendre(Function() Forme.TB IsNot Nothing AndAlso Not Forme.fTimer.Enabled AndAlso Not mouselocked))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Fin.Cancel()
+        Forme.fTimer.Enabled = False
         RemoveHandler Application.ThreadException, AddressOf Erreur
         Forme.Dispose()
         GC.Collect()
@@ -45,8 +48,8 @@ Public Class ProgrammeTests
 
     ''' <summary>
     ''' Answers each box the program raises: the message box once the screen behind it has been
-    ''' repainted, as the system repaints what a box covers, and the OK of the "download
-    ''' impossible" box.
+    ''' repainted, as the system repaints what a box covers, and the program's own box, where one
+    ''' spot lies on both its OK and its YES.
     ''' </summary>
     Private Sub Repondre()
         Dim vues As New HashSet(Of Form)
@@ -54,14 +57,14 @@ Public Class ProgrammeTests
             Thread.Sleep(100)
             Dim boites() As Form = {}
             Try
-                boites = Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot Forme AndAlso f.IsHandleCreated).ToArray()
+                boites = Application.OpenForms.Cast(Of Form).Where(Function(f) TypeOf f IsNot Form1 AndAlso f.IsHandleCreated).ToArray()
             Catch ex As InvalidOperationException
             End Try
             For Each f As Form In boites.Where(Function(b) vues.Add(b))
                 f.Invoke(New MethodInvoker(Sub()
                                                Try
                                                    If TypeOf f Is FormOuiNon Then
-                                                       Doigt(f, "Up", (480 - 440) \ 2 + 220, (800 - 240) \ 3 + 195)
+                                                       Doigt(f, "Up", (480 - 440) \ 2 + 280, (800 - 240) \ 3 + 195)
                                                    Else
                                                        Forme.Refresh()
                                                        f.Close()
@@ -80,8 +83,6 @@ Public Class ProgrammeTests
         Telecharge("getairports.aspx?code=LFML", "xml", "liste.xml")
         Telecharge("getsinglemetar.aspx?code=LFML", "xml", "LFML.txt")
         Telecharge("getsingletaf.aspx?code=LFML", "xml", "LFMLTAF.txt")
-        LicStatut = -1
-        Task.Run(AddressOf Repondre)
         Tape(Forme.TB, 240, 40)     ' menu page 2
         Tape(Forme, 240, 430)       ' Bulletins marins
         Tape(Forme, 445, 450)       ' Corse: no file, the download is refused
@@ -99,5 +100,32 @@ Public Class ProgrammeTests
         Dim historique As New Xml.XmlDocument
         historique.Load(Path.Combine(cheminCourant, "config", "histometar.xml"))
         Assert.Equal("LFML", historique.DocumentElement.FirstChild.Attributes("code").Value)
+    End Sub
+
+    <Fact>
+    Sub UnFavoriSupprimeLaisseSaCaseOuverteAUnAjout()
+        Call New config().UpdateFavori("2", "FRBR0002", "Brest")
+        Tape(Forme.TB, 140, 40)     ' menu page 1
+        Tape(Forme, 240, 540)       ' Personnaliser l'accueil
+        Tape(Forme, 300, 100)       ' slot 2, then YES to "Supprimer ce favori ?"
+        Dim favoris As New Xml.XmlDocument
+        favoris.Load(Path.Combine(cheminCourant, "config", "favoris.xml"))
+        Assert.Equal("", favoris.SelectSingleNode("/root/favori[@numero=2]").Attributes("code").Value)
+        Tape(Forme, 300, 100)       ' the emptied slot opens the keyboard
+        Assert.Equal(2, Forme.TB.Mode)
+    End Sub
+
+    <Fact>
+    Sub LeBasDUneTuileDeLAccueilOuvreSaVille()
+        AvecServeur()
+        Dim cfg As New config
+        cfg.UpdateFavori("1", "FRPA0001", "Paris")
+        cfg.UpdateFavori("3", "FRBR0002", "Brest")
+        Telecharge("getweatherchannel.aspx?codeville=FRPA0001", "xml", "FRPA0001.xml")
+        Tape(Forme.TB, 40, 40)      ' home, now with its favourites
+        Tape(Forme, 100, 166)       ' the lower part of slot 1's tile
+        Dim historique As New Xml.XmlDocument
+        historique.Load(Path.Combine(cheminCourant, "config", "historique.xml"))
+        Assert.Equal("FRPA0001", historique.DocumentElement.FirstChild.Attributes("code").Value)
     End Sub
 End Class

@@ -702,16 +702,18 @@ Partial Public Class Form1
                             Else
                                 PleineLargeur = Not Occupe(numero + 1)
                             End If
-                            ' For example, slot 5 gives row 3 and column 1, so x 0, y 300. Slot 6
-                            ' gives x 240, y 300. Full-width tiles start at x 1 and are 480 wide.
+                            ' The zones lie on the tiles as ecrans.Accueil draws them, 230x140 on rows
+                            ' of 145 px from y 35. For example, slot 5 gives row 3 and column 1, so
+                            ' x 5, y 325. Slot 6 gives x 245, y 325. Full-width tiles start at x 5
+                            ' and are 470 wide.
                             Dim ligne As Integer = CInt(Int((numero - 1) / 2) + 1)
                             Dim colonne As Integer = numero - (ligne - 1) * 2
-                            colonne = CInt((colonne - 1) * 480 / 2)
-                            ligne = (ligne - 1) * 150
+                            colonne = CInt((colonne - 1) * 480 / 2) + 5
+                            ligne = (ligne - 1) * 145 + 35
                             If PleineLargeur Then
-                                Z.AddZone(New Rectangle(1, ligne, 480, 150), "ville", favori.Attributes("code").Value, "5", 1, "E", "")
+                                Z.AddZone(New Rectangle(5, ligne, 470, 140), "ville", favori.Attributes("code").Value, "5", 1, "E", "")
                             Else
-                                Z.AddZone(New Rectangle(colonne, ligne, 240, 150), "ville", favori.Attributes("code").Value, "5", 1, "E", "")
+                                Z.AddZone(New Rectangle(colonne, ligne, 230, 140), "ville", favori.Attributes("code").Value, "5", 1, "E", "")
                             End If
                             ' The query grows as "codeville=A&codeville=B&". The server is only
                             ' called when at least one slot has a code.

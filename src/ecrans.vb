@@ -740,9 +740,10 @@ Public Class ecrans
     If Lparam2 = "confirmer" Then
       Dim o As New BoxOuiNon(pocketwindV4.langage.BTXT(9), "ouinon")
       ' On YES the whole screen is drawn again with "supprimer", and the first loop then removes
-      ' the slot.
+      ' the slot. This pass's zones go first, so the new ones are the only ones left.
       If o.reponse = "YES" Then
         Lparam2 = "supprimer"
+        Z.Clear()
         AccueilPerso()
 
       End If
@@ -1712,11 +1713,13 @@ Public Class ecrans
     Dim nodeListNow As XmlNodeList
     nodeListNow = xmlH.GetElementsByTagName("ville")
     Dim noeud As XmlNode
-    ' Any entry with the same code is removed first, so each city appears once.
+    ' Any entry with the same code is removed from the root first, so each city appears once.
+    ' Codes are unique and the node list is live, so the loop ends there.
     For Each noeud In nodeListNow
       If noeud.Attributes("code").Value = code Then
         Try
-          xmlH.RemoveChild(noeud)
+          data.RemoveChild(noeud)
+          Exit For
 
         Catch ex As Exception
           Exit Sub

@@ -722,7 +722,9 @@ Public Class metar
 
             If xn1.Attributes("code").Value = code Then
                 Try
-                    xmldoc.RemoveChild(xn1)
+                    ' The entry is the root's child; the list is live, so the loop ends here.
+                    root.RemoveChild(xn1)
+                    Exit For
                 Catch ex As Exception
                     Return
                 End Try
