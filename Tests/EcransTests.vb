@@ -120,8 +120,17 @@ Public Class EcransTests
         Ecran("airregion", "5").airregion()
         Assert.True(Genere("airregion5"))
         Ecran("airhpvent").airhpvent()
-        Ecran("airhpfroid").airhpfroid()
+        Dim froids As New Bitmap(480, 800)
+        Call New ecrans(froids, "airhpfroid").airhpfroid()
         Assert.True(Genere("airhpvent") And Genere("airhpfroid"))
+        ' The first row (y 43 to 71) lights 470 / 30 px a degree from x 5, dark (30, 30, 30) past
+        ' the coldest airport's temperature; a blank row is dark throughout.
+        Dim xml As New XmlDocument
+        xml.Load(Path.Combine(cheminCourant, "xml", "airfrance.xml"))
+        Dim t As Integer = xml.SelectNodes("//aeroport[@temperature!='']").Cast(Of XmlNode).Min(Function(n) CInt(n.Attributes("temperature").Value))
+        Dim fin As Integer = 5 + CInt(470 / 30 * t)
+        Assert.NotEqual(Color.FromArgb(30, 30, 30), froids.GetPixel(fin - 4, 68))
+        Assert.Equal(Color.FromArgb(30, 30, 30), froids.GetPixel(fin + 4, 68))
     End Sub
 
     <Fact>

@@ -1614,10 +1614,11 @@ Public Class ecrans
         End If
       Next
 
-      ' Bubble sort over every slot up to Count, including unfilled ones. Those hold Nothing,
-      ' which converts to 0 in the comparison. Only rows 1 to 4 are swapped.
-      For i = 0 To nodeListairport.Count - 1
-        For j = 0 To nodeListairport.Count - 1
+      ' Bubble sort over the i slots filled above; the unfilled ones stay at the end. Only rows 1
+      ' to 4 are swapped.
+      Dim nbaeroports As Integer = i
+      For i = 0 To nbaeroports - 1
+        For j = 0 To nbaeroports - 2
           If (CType(Airportinfos(champdetri, j), Integer) < CType(Airportinfos(champdetri, j + 1), Integer) And SensTri = -1) Or (CType(Airportinfos(champdetri, j), Integer) > CType(Airportinfos(champdetri, j + 1), Integer) And SensTri = 1) Then
             'inverser les valeurs
             For k As Integer = 1 To 4
