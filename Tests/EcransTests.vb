@@ -85,6 +85,16 @@ Public Class EcransTests
         Dim historique As New XmlDocument
         historique.Load(Path.Combine(cheminCourant, "config", "histometar.xml"))
         Assert.Equal("Marseille Provence", historique.DocumentElement.FirstChild.Attributes("ville").Value)
+        ' Statute miles: "1 1/2SM" is 2414 m, "1/2SM" 805 m; a TAF wind in metres per second.
+        For Each code As String In {"KJFK", "UUEE"}
+            Telecharge("getsinglemetar.aspx?code=" & code, "xml", code & ".txt")
+            Telecharge("getsingletaf.aspx?code=" & code, "xml", code & "TAF.txt")
+        Next
+        texte = CStr(New metar("KJFK", "New York Kennedy").MetarTaf)
+        Assert.Equal(2, Split(texte, "Visibilité 2414m").Length - 1)
+        Assert.Contains("Visibilité 805m", texte)
+        texte = CStr(New metar("UUEE", "Moscou Cheremetievo").MetarTaf)
+        Assert.Contains("soufflant à 06 m/s", texte)
     End Sub
 
     <Fact>
@@ -131,6 +141,11 @@ Public Class EcransTests
         Dim fin As Integer = 5 + CInt(470 / 30 * t)
         Assert.NotEqual(Color.FromArgb(30, 30, 30), froids.GetPixel(fin - 4, 68))
         Assert.Equal(Color.FromArgb(30, 30, 30), froids.GetPixel(fin + 4, 68))
+        ' Two airports: two rows, and nothing in the third (y 103 to 131).
+        File.WriteAllText(Path.Combine(cheminCourant, "xml", "airfrance.xml"), "<root><region numero='1' nom='Nord'><aeroport code='LFPG' ville='Paris' vent='9' temperature='8'/><aeroport code='LFQQ' ville='Lille' vent='14' temperature='6'/></region></root>")
+        Dim vents As New Bitmap(480, 800)
+        Call New ecrans(vents, "airhpvent").airhpvent()
+        Assert.Equal(CouleurFond.ToArgb(), vents.GetPixel(240, 117).ToArgb())
     End Sub
 
     <Fact>

@@ -58,6 +58,14 @@ Public Class PiecesTests
         l.GoBack()
         Assert.Equal(1, l.CurLevel)
         l.dispose()
+        ' A continent with no country yet: its level shows the empty message.
+        File.WriteAllText(Path.Combine(cheminCourant, "config", "vide.xml"), "<root><continent nom='Europa'><pays code='ES' nom='Spanien' nb='3'/></continent><continent nom='Asien'/></root>")
+        l = New liste("config", "vide.xml", "Pays", "code", True, "nom", "nom", "", "Continents", "Pays", "", "nb")
+        l.start()
+        l.TestClick(Z.GetCliked(100, 90))
+        Assert.Equal(2, l.CurLevel)
+        Assert.Equal(100, l.H)
+        l.dispose()
         LangageCourant = 1
     End Sub
 
@@ -84,6 +92,12 @@ Public Class PiecesTests
         Doigt(tb, "Up", 250, 40)
         Assert.Equal({"change 2", "up 2"}, menus)
         Assert.Equal(2, tb.GetMenuActif)
+        ' Dragged on past the right edge, the finger stays on the last tab.
+        Doigt(tb, "Down", 250, 40)
+        Doigt(tb, "Move", 600, 40)
+        Doigt(tb, "Move", 700, 40)
+        Doigt(tb, "Up", 700, 40)
+        Assert.Equal({"change 2", "up 2", "change 4", "up 4"}, menus)
     End Sub
 
     <Fact>
@@ -144,7 +158,8 @@ Public Class PiecesTests
         Assert.True(Attendre(Function() ville IsNot Nothing))
         Assert.Equal("43.3 5.4", position)
         Assert.Equal("FRMA0003@Marseille", ville)
-        Assert.NotNull(g.BMP)
+        ' Satellite 5, the highest (57 px out), at azimuth 120°: right of the centre (84, 84) and below.
+        Assert.Equal(Color.Green.ToArgb(), g.BMP.GetPixel(137, 116).ToArgb())
         g.Dispose()
         Environment.SetEnvironmentVariable("POCKETWIND_GPS", Nothing)
     End Sub

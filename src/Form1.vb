@@ -237,6 +237,7 @@ Partial Public Class Form1
         Dim destEcran As New Rectangle(0, 0, CInt(BMPtemp.Width * Echelle), CInt(BMPtemp.Height * Echelle))
         Dim srcEcran As New Rectangle(0, 0, BMPtemp.Width, BMPtemp.Height)
         gEcran.DrawImage(BMPtemp, destEcran, srcEcran, GraphicsUnit.Pixel)
+        gEcran.Dispose()
         BMPtemp.Dispose()
     End Sub
 
@@ -1351,12 +1352,16 @@ Partial Public Class Form1
     Private Sub downloader_FileDownloadAttempting() Handles downloader.FileDownloadAttempting
         lockmouse(True)
         debugme("downloader Attempt downloading " & downloader.CurrentFile.Path)
-        dessin.DrawTitreHilight(Me.CreateGraphics, 0, 0, 480, langage.TXT(4))
+        Using gTitre As Graphics = Me.CreateGraphics
+            dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(4))
+        End Using
     End Sub
 
     Private Sub downloader_FileDownloadSucceeded() Handles downloader.FileDownloadSucceeded
         If Not downloader.fini Then
-            dessin.DrawTitreHilight(Me.CreateGraphics, 0, 0, 480, langage.TXT(5))
+            Using gTitre As Graphics = Me.CreateGraphics
+                dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(5))
+            End Using
             debugme("downloader " & downloader.CurrentFile.Name & " : SUCCES")
         End If
     End Sub
@@ -1368,13 +1373,17 @@ Partial Public Class Form1
     Private Sub downloader_FileDownloadFailed() Handles downloader.FileDownloadFailed
         debugme("downloader FAILED")
         HasToBeGenerated = False
-        dessin.DrawTitreHilight(Me.CreateGraphics, 0, 0, 480, "FAILED")
+        Using gTitre As Graphics = Me.CreateGraphics
+            dessin.DrawTitreHilight(gTitre, 0, 0, 480, "FAILED")
+        End Using
     End Sub
 
     Private Sub downloader_Completed() Handles downloader.Completed
         debugme("downloader COMPLETED")
         HasToBeGenerated = True
-        dessin.DrawTitreHilight(Me.CreateGraphics, 0, 0, 480, langage.TXT(6))
+        Using gTitre As Graphics = Me.CreateGraphics
+            dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(6))
+        End Using
         ' In zoom mode the downloaded picture is loaded for panning and the toolbar shows zoom
         ' out, back and zoom in. Other modes draw their screen through the callback.
         If ModeTravail = "Z" Then
@@ -1401,7 +1410,9 @@ Partial Public Class Form1
             If ModeTravail = "Z" Or ModeTravail = "T" Then
                 Me.ReDraw("dwwnl " & downloader.CurrentFilePercentage(0).ToString)
             Else
-                dessin.DrawTitreHilight(Me.CreateGraphics, 0, 0, 480, langage.TXT(2))
+                Using gTitre As Graphics = Me.CreateGraphics
+                    dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(2))
+                End Using
             End If
         End If
     End Sub
@@ -1659,7 +1670,9 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Wait(ByVal txt As String)
-        dessin.DrawTitreHilight(Me.CreateGraphics, 0, 0, 480, txt)
+        Using gTitre As Graphics = Me.CreateGraphics
+            dessin.DrawTitreHilight(gTitre, 0, 0, 480, txt)
+        End Using
     End Sub
 
 End Class

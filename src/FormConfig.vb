@@ -102,17 +102,19 @@ Public Class FormConfig
             ' failed write therefore still changes the current session.
             lesElements = objDocXMLlocal.DocumentElement.GetElementsByTagName("config")
             ConfigXMLtoVAR(lesElements)
-            ' on sauvegarde le nouveau fichier
-            System.IO.File.Delete(Fichier)
+            ' on sauvegarde le nouveau fichier, qui ne remplace l'ancien qu'une fois écrit
             Try
                 ' Passing Nothing as the encoding makes XmlTextWriter write UTF-8.
-                Dim writer As New XmlTextWriter(Fichier, Nothing)
+                Dim writer As New XmlTextWriter(Fichier & ".new", Nothing)
                 writer.Formatting = System.Xml.Formatting.Indented
                 objDocXMLlocal.Save(writer)
                 writer.Close()
+                System.IO.File.Delete(Fichier)
+                System.IO.File.Move(Fichier & ".new", Fichier)
             Catch excpt As Exception
-                ' A write failure is only logged; the form still closes.
+                ' A write failure keeps the old file and is shown; the form still closes.
                 debugme("writer ERREUR " & excpt.Message)
+                MsgBox("Impossible d'enregistrer le fichier config.xml : " & excpt.Message, MsgBoxStyle.Critical, "Erreur de sauvegarde")
             End Try
         End If
 

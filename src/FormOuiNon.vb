@@ -73,7 +73,7 @@ Public Class FormOuiNon
         splashSrc.Height = BMPmain.Height
 
         g = Me.CreateGraphics()
-        g.Clip = New Region(splashRegion)
+        g.SetClip(splashRegion)
 
         Draw(True)
     End Sub
@@ -89,6 +89,10 @@ Public Class FormOuiNon
         If Me.BMPmain IsNot Nothing Then
             Me.BMPmain.Dispose()
             Me.BMPmain = Nothing
+        End If
+        If g IsNot Nothing Then
+            g.Dispose()
+            g = Nothing
         End If
         Me.Close()
     End Sub

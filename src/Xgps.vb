@@ -115,11 +115,12 @@ Public Class Xgps
         Else
             G.FillEllipse(New SolidBrush(Color.White), New Rectangle(84, 84, 10, 10))
             ' The highest elevation seen lands 57 px from (84,84); half of it lands 28.5 px away.
+            ' The azimuth, in degrees clockwise from north, puts north up and east to the right.
             For i = 1 To LesSats.Length - 1
                 G.FillEllipse(New SolidBrush(IIf(LesSats(i).IsOn, Color.Green, Color.Red)), _
-                                New Rectangle(84 + (LesSats(i).Elevation / ElevationMax * 57 * Math.Cos(LesSats(i).Azimuth)), 84 - (LesSats(i).Elevation / ElevationMax * 57 * Math.Sin(LesSats(i).Azimuth)), 8, 8))
+                                New Rectangle(84 + (LesSats(i).Elevation / ElevationMax * 57 * Math.Sin(deg2rad(LesSats(i).Azimuth))), 84 - (LesSats(i).Elevation / ElevationMax * 57 * Math.Cos(deg2rad(LesSats(i).Azimuth))), 8, 8))
                 G.DrawEllipse(New Pen(CType(IIf(LesSats(i).IsOn, Color.DarkGreen, Color.DarkRed), Color)), _
-                                New Rectangle(84 + (LesSats(i).Elevation / ElevationMax * 57 * Math.Cos(LesSats(i).Azimuth)), 84 - (LesSats(i).Elevation / ElevationMax * 57 * Math.Sin(LesSats(i).Azimuth)), 8, 8))
+                                New Rectangle(84 + (LesSats(i).Elevation / ElevationMax * 57 * Math.Sin(deg2rad(LesSats(i).Azimuth))), 84 - (LesSats(i).Elevation / ElevationMax * 57 * Math.Cos(deg2rad(LesSats(i).Azimuth))), 8, 8))
 
                 dessin.DrawTxt(G, 175, 8 + ((i - 1) * 13), LesSats(i).ID, Color.Gray, 5)
                 G.FillRectangle(New SolidBrush(Color.Gray), 194, 14 + ((i - 1) * 13), 90, 5)
@@ -373,6 +374,8 @@ Public Class Xgps
             SR = New System.IO.StreamReader(Fichier)
             res = SR.ReadToEnd
             SR.Close()
+            ' An answer without the separator (empty, or an error page) names no town.
+            If InStr(res, "@") = 0 Then res = "@"
             _Ville = res.Split(CChar("@"))(1)
             _Code = res.Split(CChar("@"))(0)
 

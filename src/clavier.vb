@@ -117,6 +117,7 @@ Partial Public Class clavier
         Else
             Me.drawTouche(GG, lig, col, OnOff)
         End If
+        GG.Dispose()
     End Sub
 
 
@@ -177,7 +178,7 @@ Partial Public Class clavier
         Ddest = New Rectangle((col - 1) * 48, Yclavier + (lig - 1) * 55 + 4, Me._BMPtouche1.Width, Me._BMPtouche1.Height / 2)
         X = G.MeasureString(Lettre, Me.F).Width
         G.DrawImage(Me._BMPtouche1, Ddest, Dsource, GraphicsUnit.Pixel)
-        G.DrawString(Lettre, Me.F, New SolidBrush(Color.White), (col - 1) * 48 + 24 - X / 2, Yclavier + (lig - 1) * 55 + 8)
+        G.DrawString(Lettre, Me.F, Brushes.White, (col - 1) * 48 + 24 - X / 2, Yclavier + (lig - 1) * 55 + 8)
     End Sub
     Private Sub drawSpace(ByVal G As Graphics, ByVal OnOff As Boolean)
         Dim X As Integer, Y As Integer
@@ -190,7 +191,7 @@ Partial Public Class clavier
         Ddest = New Rectangle(312 - Me._BMPtouche2.Width / 4, 394, Me._BMPtouche2.Width, Me._BMPtouche2.Height / 2)
         X = G.MeasureString("Espace", Me.Fsmall).Width
         G.DrawImage(Me._BMPtouche2, Ddest, Dsource, GraphicsUnit.Pixel)
-        G.DrawString("Espace", Me.Fsmall, New SolidBrush(Color.White), 336 - X / 2, 409)
+        G.DrawString("Espace", Me.Fsmall, Brushes.White, 336 - X / 2, 409)
 
     End Sub
     Private Sub drawBackSpace(ByVal G As Graphics, ByVal OnOff As Boolean)
@@ -203,7 +204,7 @@ Partial Public Class clavier
         X = G.MeasureString("◄", Me.F).Width
 
         G.DrawImage(Me._BMPtouche2, Ddest, Dsource, GraphicsUnit.Pixel)
-        G.DrawString("◄", Me.F, New SolidBrush(Color.White), 432 - X / 2, 398)
+        G.DrawString("◄", Me.F, Brushes.White, 432 - X / 2, 398)
     End Sub
 
 

@@ -65,6 +65,7 @@ Public Class config
         Else
             MsgBox("Fichier config.xml introuvable", MsgBoxStyle.Critical, "Fichier manquant")
             Application.Exit()
+            Exit Sub
         End If
 
         ' Every element named section anywhere in the document is searched. In each one, every
@@ -79,17 +80,19 @@ Public Class config
             Next
         Next
 
-        If IO.File.Exists(pathconfig) Then
-            IO.File.Delete(pathconfig)
-        End If
-        ' sauvegarder le fichier config.xml dans le répertoire config
+        ' sauvegarder le fichier config.xml dans le répertoire config ; le nouveau fichier ne
+        ' remplace l'ancien qu'une fois écrit
         '------------------------------------------------------------
 
         Try
-            Dim sEnregistrerXML As Xml.XmlTextWriter = New Xml.XmlTextWriter(pathconfig, Nothing)
+            Dim sEnregistrerXML As Xml.XmlTextWriter = New Xml.XmlTextWriter(pathconfig & ".new", Nothing)
             sEnregistrerXML.Formatting = System.Xml.Formatting.Indented
             xml.Save(sEnregistrerXML)
             sEnregistrerXML.Close()
+            If IO.File.Exists(pathconfig) Then
+                IO.File.Delete(pathconfig)
+            End If
+            IO.File.Move(pathconfig & ".new", pathconfig)
         Catch ex As Exception
             MsgBox("Impossible d'enregistrer le fichier config.xml dans le répertoire config. Pocketwind va se fermer.", MsgBoxStyle.Critical, "Erreur d'initialisation")
             Application.Exit()
@@ -112,13 +115,12 @@ Public Class config
         Dim MonFichier As IO.FileInfo
         For Each MonFichier In MesFichiers
             ' With PreserveMenus set, only files whose name begins with "menu" are kept. All
-            ' others go regardless of age.
+            ' others go regardless of age. Without it, only files nbjours old or more go.
             If PreserveMenus Then
                 If Not InStr(MonFichier.Name, "menu") = 1 Then
                     MonFichier.Delete()
                 End If
             Else
-                MonFichier.Delete()
                 If DateDiff(DateInterval.Day, MonFichier.LastAccessTime, Now) >= nbjours Then
                     MonFichier.Delete()
                 End If

@@ -392,7 +392,7 @@ Public Class ecrans
               'graduations du thermo
               ville = VGetXMLvalue(Xmld, "/root/now/T")
               Dim T As Integer
-              If VGetXMLvalue(XMLf1, "/root/now/F") <> "" Then
+              If VGetXMLvalue(Xmld, "/root/now/F") <> "" Then
                 T = VGetXMLvalue(Xmld, "/root/now/F")
               Else
                 If IsNumeric(ville) Then
@@ -1630,11 +1630,11 @@ Public Class ecrans
         Next
       Next
       Dim rect As Rectangle
-      ' Only the first 15 ranked slots are drawn. Slot i goes at y = (i - 1) × 30 + 73, so slot 0
-      ' sits at 43.
-      For i = 0 To 14
+      ' Only the first 15 ranked slots are drawn, and no more than the array holds; an empty slot
+      ' draws nothing. Slot i goes at y = (i - 1) × 30 + 73, so slot 0 sits at 43.
+      For i = 0 To Math.Min(14, UBound(Airportinfos, 2))
 
-        If Not IsDBNull(Airportinfos(1, i)) Then
+        If Not IsNothing(Airportinfos(1, i)) Then
           rect = New Rectangle(5, (i - 1) * 30 + 73, 470, 28)
           GradientFill.Fill(G, rect, couleur1, couleur2, GradientFill.FillDirection.LeftToRight)
           G.DrawRectangle(New Pen(Color.Black), rect)

@@ -275,30 +275,35 @@ Public Class liste
                 Next
 
                 '*** Dessine les lignes
-                BMPliste = New Bitmap(Lliste, NBrNodes * HZone)
-                Dim G As Graphics = Graphics.FromImage(BMPliste)
-                G.Clear(Color.Black)
-                For Each Node In Content
-                    If LevelCourant >= 2 Then
-                        If Node.Attributes(0).Value = ChampRecherche(1) Then
-                            For Each subNode In Node
-                                If LevelCourant = 3 Then
-                                    If subNode.Attributes(0).Value = ChampRecherche(2) Then
-                                        For Each subsubNode In subNode
-                                            DrawNode(G, subsubNode, Y) : Y = Y + HZone
-                                        Next
+                ' An entry whose sub-level holds no row shows the empty message.
+                If NBrNodes = 0 Then
+                    ListeIsEmpty()
+                Else
+                    BMPliste = New Bitmap(Lliste, NBrNodes * HZone)
+                    Dim G As Graphics = Graphics.FromImage(BMPliste)
+                    G.Clear(Color.Black)
+                    For Each Node In Content
+                        If LevelCourant >= 2 Then
+                            If Node.Attributes(0).Value = ChampRecherche(1) Then
+                                For Each subNode In Node
+                                    If LevelCourant = 3 Then
+                                        If subNode.Attributes(0).Value = ChampRecherche(2) Then
+                                            For Each subsubNode In subNode
+                                                DrawNode(G, subsubNode, Y) : Y = Y + HZone
+                                            Next
+                                        End If
+                                    Else
+                                        DrawNode(G, subNode, Y) : Y = Y + HZone
                                     End If
-                                Else
-                                    DrawNode(G, subNode, Y) : Y = Y + HZone
-                                End If
-                            Next
-                        End If
-                    Else
-                        DrawNode(G, Node, Y) : Y = Y + HZone
+                                Next
+                            End If
+                        Else
+                            DrawNode(G, Node, Y) : Y = Y + HZone
 
-                    End If
-                Next
-                G.Dispose()
+                        End If
+                    Next
+                    G.Dispose()
+                End If
             End If
         End If
         ' The title shows langage.TXT(2) until the first build, then the title passed to New.

@@ -126,7 +126,7 @@ Public Class metar
                                 NumeroParam = NumeroParam + 1
                             End If
                         Case 4
-                            If Mid(ElementMeteo, Len(ElementMeteo) - 1) = "KT" Or Mid(ElementMeteo, Len(ElementMeteo) - 1) = "MPS" Then
+                            If Mid(ElementMeteo, Len(ElementMeteo) - 1) = "KT" Or Mid(ElementMeteo, Len(ElementMeteo) - 2) = "MPS" Then
                                 If Mid(ElementMeteo, 1, 3) = "VRB" Then
                                     ResultString = ResultString & vbCrLf & "Vent variable "
                                 Else
@@ -134,10 +134,11 @@ Public Class metar
                                     ResultString = ResultString & " (" & Mid(ElementMeteo, 1, 3) & "°)"
                                 End If
                                 ' Speed is the two characters after the direction, and the gust is
-                                ' the two after G: "27015G25KT" gives 15 and 25.
-                                ResultString = ResultString & " soufflant à " & Mid(ElementMeteo, 4, 2) & " noeuds"
+                                ' the two after G: "27015G25KT" gives 15 and 25, in knots, or in
+                                ' metres per second for MPS.
+                                ResultString = ResultString & " soufflant à " & Mid(ElementMeteo, 4, 2) & IIf(InStr(ElementMeteo, "MPS") > 0, " m/s", " noeuds")
                                 If InStr(ElementMeteo, "G") > 0 Then
-                                    ResultString = ResultString & vbCrLf & "avec des rafales à " & Mid(ElementMeteo, InStr(ElementMeteo, "G") + 1, 2) & " noeuds"
+                                    ResultString = ResultString & vbCrLf & "avec des rafales à " & Mid(ElementMeteo, InStr(ElementMeteo, "G") + 1, 2) & IIf(InStr(ElementMeteo, "MPS") > 0, " m/s", " noeuds")
                                 End If
                                 NumeroParam = NumeroParam + 1
                             Else
@@ -171,20 +172,22 @@ Public Class metar
                                 ' parsing resumes at the TX/TN phase.
                                 NumeroParam = 9
                             Else
-                                ' A one-character token is held and appended to the following
-                                ' token, and the phase does not advance on it.
+                                ' A one-character token (whole miles) is held and put before the
+                                ' following token, and the phase does not advance on it.
                                 If Len(ElementMeteo) = 1 Then
                                     Mois = ElementMeteo
                                 Else
-                                    ElementMeteo = ElementMeteo + Mois
+                                    ' "1" then "1/2SM" give "1 1/2SM", and the held value is used once.
+                                    ElementMeteo = Trim(Mois & " " & ElementMeteo)
+                                    Mois = ""
                                     If InStr(ElementMeteo, "SM") <> 0 Then
                                         ElementMeteo = Replace(ElementMeteo, "SM", "")
                                         ElementMeteo = Replace(ElementMeteo, "M", "")
-                                        ElementMeteo = Replace(ElementMeteo, "1/4", "0,25")
-                                        ElementMeteo = Replace(ElementMeteo, "2/4", "0,5")
-                                        ElementMeteo = Replace(ElementMeteo, "3/4", "0,75")
+                                        ElementMeteo = Replace(ElementMeteo, "1/4", "0" & SeparateurDecimal & "25")
+                                        ElementMeteo = Replace(ElementMeteo, "1/2", "0" & SeparateurDecimal & "5")
+                                        ElementMeteo = Replace(ElementMeteo, "3/4", "0" & SeparateurDecimal & "75")
                                         If InStr(ElementMeteo, " ") > 0 Then
-                                            ElementMeteo = ElementMeteo.Split(New Char() {" "})(0) + ElementMeteo.Split(New Char() {" "})(1)
+                                            ElementMeteo = CDbl(ElementMeteo.Split(New Char() {" "})(0)) + CDbl(ElementMeteo.Split(New Char() {" "})(1))
                                         End If
                                         ' A leading P means more than the given value. The P is
                                         ' removed before conversion and the text says "supérieure
@@ -196,10 +199,9 @@ Public Class metar
                                             ElementMeteo = CInt(ElementMeteo * 1.609344 * 1000) & "m"
                                             ResultString = ResultString & "Visibilité supérieure à " & ElementMeteo & ". "
                                         Else
-                                            ' "3" gives 4828.032, written as "4828m". The "0,25"
-                                            ' style fractions become numbers only through this
-                                            ' multiplication, so they depend on the current
-                                            ' culture reading a comma as the decimal separator.
+                                            ' "3" gives 4828.032, written as "4828m". The fractions
+                                            ' are written with the current culture's decimal
+                                            ' separator, which this multiplication reads back.
                                             ElementMeteo = CInt(ElementMeteo * 1.609344 * 1000) & "m"
                                             ResultString = ResultString & "Visibilité " & ElementMeteo & ". "
                                         End If
@@ -389,15 +391,17 @@ Public Class metar
                             If Len(ElementMeteo) = 1 Then
                                 Mois = ElementMeteo
                             Else
-                                ElementMeteo = ElementMeteo + Mois
+                                ' "1" then "1/2SM" give "1 1/2SM", and the held value is used once.
+                                ElementMeteo = Trim(Mois & " " & ElementMeteo)
+                                Mois = ""
                                 If InStr(ElementMeteo, "SM") <> 0 Then
                                     ElementMeteo = Replace(ElementMeteo, "SM", "")
                                     ElementMeteo = Replace(ElementMeteo, "M", "")
-                                    ElementMeteo = Replace(ElementMeteo, "1/4", "0,25")
-                                    ElementMeteo = Replace(ElementMeteo, "2/4", "0,5")
-                                    ElementMeteo = Replace(ElementMeteo, "3/4", "0,75")
+                                    ElementMeteo = Replace(ElementMeteo, "1/4", "0" & SeparateurDecimal & "25")
+                                    ElementMeteo = Replace(ElementMeteo, "1/2", "0" & SeparateurDecimal & "5")
+                                    ElementMeteo = Replace(ElementMeteo, "3/4", "0" & SeparateurDecimal & "75")
                                     If InStr(ElementMeteo, " ") > 0 Then
-                                        ElementMeteo = ElementMeteo.Split(New Char() {" "})(0) + ElementMeteo.Split(New Char() {" "})(1)
+                                        ElementMeteo = CDbl(ElementMeteo.Split(New Char() {" "})(0)) + CDbl(ElementMeteo.Split(New Char() {" "})(1))
                                     End If
                                     ElementMeteo = CInt(ElementMeteo * 1.609344 * 1000) & "m"
                                 Else
@@ -741,16 +745,18 @@ Public Class metar
 
         ' The new entry is placed first, so the most recent airport heads the list.
         root.InsertBefore(elAero, root.FirstChild)
-        If (System.IO.File.Exists(xmlpath)) Then
-            System.IO.File.Delete(xmlpath)
-        End If
         Try
-            Dim xmltw As New System.Xml.XmlTextWriter(xmlpath, Nothing)
+            ' The new file replaces the old one only once it is written.
+            Dim xmltw As New System.Xml.XmlTextWriter(xmlpath & ".new", Nothing)
             With xmltw
                 .Formatting = System.Xml.Formatting.Indented
             End With
             xmldoc.Save(xmltw)
             xmltw.Close()
+            If (System.IO.File.Exists(xmlpath)) Then
+                System.IO.File.Delete(xmlpath)
+            End If
+            System.IO.File.Move(xmlpath & ".new", xmlpath)
         Catch ex As Exception
             ' Write errors are only logged, and the caller is not told.
             debugme("writer ERREUR " & ex.Message)

@@ -112,6 +112,7 @@ Public Class toolbar
         Dim g As Graphics
         g = Me.CreateGraphics()
         g.DrawImage(BMP, 0, 0)
+        g.Dispose()
 
     End Sub
 
@@ -169,9 +170,12 @@ Public Class toolbar
 
         Select Case NBcases
             Case 5
-                If MenuActif <> Int((e.X - 1) / (BMPfond.Width * ScreenScale / NBcases)) Then
+                ' While the mouse is captured the finger may go past either edge: the index is
+                ' kept between the first and the last tab.
+                If MenuActif <> Math.Min(Math.Max(Int((e.X - 1) / (BMPfond.Width * ScreenScale / NBcases)), 0), NBcases - 1) Then
                     MenuActif = Int((e.X - 1) / (BMPfond.Width * ScreenScale / NBcases))
                     If MenuActif < 0 Then MenuActif = 0
+                    If MenuActif > NBcases - 1 Then MenuActif = NBcases - 1
 
                     RaiseEvent MenuChange(MenuActif)
                 End If

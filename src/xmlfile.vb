@@ -39,18 +39,17 @@ Public Class xmlfile
         ''[Sorties]    True si la sauvegarde a réussi
         ''[Action]     Sauve le document dans le fichier spécifié dans 'Load'
 
-        If IO.File.Exists(LocalPath) Then
-            ' The old file is gone before writing starts; a failure below leaves no file at
-            ' LocalPath.
-            IO.File.Delete(LocalPath)
-        End If
-
         Try
-            ' Formate le fichier
-            Dim writ As New Xml.XmlTextWriter(LocalPath, Nothing)
+            ' Formate le fichier ; the new file replaces the old one only once it is written, so
+            ' a failure leaves the old file at LocalPath.
+            Dim writ As New Xml.XmlTextWriter(LocalPath & ".new", Nothing)
             writ.Formatting = Xml.Formatting.Indented
             XmlDoc.Save(writ)
             writ.Close()
+            If IO.File.Exists(LocalPath) Then
+                IO.File.Delete(LocalPath)
+            End If
+            IO.File.Move(LocalPath & ".new", LocalPath)
             Return True
         Catch ex As Exception
             MsgBox("Impossible d'enregistrer le fichier " & LocalPath & ".", MsgBoxStyle.Critical, "Erreur de sauvegarde")

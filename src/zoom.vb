@@ -85,8 +85,9 @@ Public Class zoom
             _ZoomLevel = ScreenWidth / _BMP.Width
             _ZoomMini = _ZoomLevel
         Else
-            ' _ZoomMini stays 0 here, so zooming out of a narrower photo is only stopped at 0.
+            ' A narrower photo is shown at its own size, which is also its zoom-out limit.
             _ZoomLevel = 1.0F
+            _ZoomMini = _ZoomLevel
         End If
 
         _X = (ScreenWidth - (_BMP.Width * _ZoomLevel)) / 2
