@@ -177,12 +177,14 @@ Partial Public Class Form1
                 If Not downloader.IsFini Then
                     ' The bar is 440 design pixels wide, scaled by Echelle. At 50 % with Echelle 1
                     ' the green part is 220 px wide.
-                    g.FillRectangle(New SolidBrush(Color.Black), CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
+                    g.FillRectangle(Brushes.Black, CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
                     Try
-                        g.FillRectangle(New SolidBrush(Color.LightGreen), CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle * downloader.CurrentFilePercentage(0) / 100), 20)
+                        g.FillRectangle(Brushes.LightGreen, CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle * downloader.CurrentFilePercentage(0) / 100), 20)
                     Catch ex As Exception
                     End Try
-                    g.DrawRectangle(New Pen(Color.Black, 2), CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
+                    Using crayon As New Pen(Color.Black, 2)
+                        g.DrawRectangle(crayon, CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
+                    End Using
                 ElseIf Photo IsNot Nothing Then
                     If Photo.BMP IsNot Nothing Then
                         Dim srcPhoto As New Rectangle(0, 0, Photo.Width, Photo.Height)
@@ -194,14 +196,16 @@ Partial Public Class Form1
             Case Modes.TEXTE
                 g.DrawImage(BMPmain, 0, 0)
                 If Not downloader.IsFini Then
-                    g.FillRectangle(New SolidBrush(Color.Black), CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
+                    g.FillRectangle(Brushes.Black, CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
                     Try
                         If downloader.CurrentFilePercentage(0) > 0 Then
-                            g.FillRectangle(New SolidBrush(Color.LightGreen), CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle * downloader.CurrentFilePercentage(0) / 100), 20)
+                            g.FillRectangle(Brushes.LightGreen, CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle * downloader.CurrentFilePercentage(0) / 100), 20)
                         End If
                     Catch ex As Exception
                     End Try
-                    g.DrawRectangle(New Pen(Color.Black, 2), CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
+                    Using crayon As New Pen(Color.Black, 2)
+                        g.DrawRectangle(crayon, CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
+                    End Using
                 ElseIf LeTexte IsNot Nothing AndAlso LeTexte.BMP IsNot Nothing Then
                     dessin.DrawTitre(g, 0, 0, 480, LeTexte.titre)
                     ' Text scrolls the same way under a 40 px title band. Row 40 - Y of the text
@@ -215,7 +219,9 @@ Partial Public Class Form1
                 g.DrawImage(BMPmain, 0, 0)
                 If clavier.BMP IsNot Nothing Then
                     g.DrawImage(clavier.BMP, 0, 0)
-                    g.FillRectangle(New SolidBrush(CouleurFond), 0, clavier.getYmot + 6, 480, 57)
+                    Using pinceau As New SolidBrush(CouleurFond)
+                        g.FillRectangle(pinceau, 0, clavier.getYmot + 6, 480, 57)
+                    End Using
                     ' Only the last 10 characters of a long word are shown. For example, a
                     ' 12-character word starts at character 3.
                     If clavier.mot.Length > 9 Then
@@ -1289,7 +1295,9 @@ Partial Public Class Form1
         If downloader.Files.Count > 0 Then
             lockmouse(True)
             debugme("download demandé")
-            dessin.DrawTitreHilight(Me.CreateGraphics, 0, 0, 480, langage.TXT(58))
+            Using gTitre As Graphics = Me.CreateGraphics
+                dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(58))
+            End Using
             Dim box As BoxOuiNon
             ' The user is asked before connecting only when automatic connection is off.
             If ConnexionManager.IsConnected Then
@@ -1430,7 +1438,9 @@ Partial Public Class Form1
         ReDraw()
         ' The name of the menu under the finger is overlaid on the freshly drawn frame. The text
         ' is scaled by ScreenScale.
-        dessin.DrawTxt(Me.CreateGraphics, 0, 150, M(TB.GetMenuActif), Color.White, CInt(26 * ScreenScale), FontStyle.Bold, StringAlignment.Center, ScreenWidth, 0, False, True, False)
+        Using gTitre As Graphics = Me.CreateGraphics
+            dessin.DrawTxt(gTitre, 0, 150, M(TB.GetMenuActif), Color.White, CInt(26 * ScreenScale), FontStyle.Bold, StringAlignment.Center, ScreenWidth, 0, False, True, False)
+        End Using
     End Sub
 
     Private Sub tb_menuchange(ByVal menu As Integer) Handles TB.MenuChange
@@ -1438,7 +1448,9 @@ Partial Public Class Form1
             Exit Sub
         End If
         ReDraw()
-        dessin.DrawTxt(Me.CreateGraphics, 0, 150, M(TB.GetMenuActif), Color.White, CInt(26 * ScreenScale), FontStyle.Bold, StringAlignment.Center, ScreenWidth, 0, False, True, False)
+        Using gTitre As Graphics = Me.CreateGraphics
+            dessin.DrawTxt(gTitre, 0, 150, M(TB.GetMenuActif), Color.White, CInt(26 * ScreenScale), FontStyle.Bold, StringAlignment.Center, ScreenWidth, 0, False, True, False)
+        End Using
     End Sub
 
     Private Sub tb_menuup(ByVal menu As Integer) Handles TB.MenuUp

@@ -105,10 +105,10 @@ Public Class FormConfig
             ' on sauvegarde le nouveau fichier, qui ne remplace l'ancien qu'une fois écrit
             Try
                 ' Passing Nothing as the encoding makes XmlTextWriter write UTF-8.
-                Dim writer As New XmlTextWriter(Fichier & ".new", Nothing)
-                writer.Formatting = System.Xml.Formatting.Indented
-                objDocXMLlocal.Save(writer)
-                writer.Close()
+                Using writer As New XmlTextWriter(Fichier & ".new", Nothing)
+                    writer.Formatting = System.Xml.Formatting.Indented
+                    objDocXMLlocal.Save(writer)
+                End Using
                 System.IO.File.Delete(Fichier)
                 System.IO.File.Move(Fichier & ".new", Fichier)
             Catch excpt As Exception

@@ -99,6 +99,7 @@ Public Class Xgps
         Dim i, c As Integer
 
 
+        If Not _BMP Is Nothing Then _BMP.Dispose()
         _BMP = New Bitmap(TBMP.Width, TBMP.Height + 100)
         Dim G As Graphics = Graphics.FromImage(_BMP)
         G.Clear(CouleurFond)
@@ -113,25 +114,25 @@ Public Class Xgps
             dessin.DrawTxt(G, 0, 180, "slide à nouveau vers le haut.", Color.White, 9, , StringAlignment.Center)
 
         Else
-            G.FillEllipse(New SolidBrush(Color.White), New Rectangle(84, 84, 10, 10))
+            G.FillEllipse(Brushes.White, New Rectangle(84, 84, 10, 10))
             ' The highest elevation seen lands 57 px from (84,84); half of it lands 28.5 px away.
             ' The azimuth, in degrees clockwise from north, puts north up and east to the right.
             For i = 1 To LesSats.Length - 1
-                G.FillEllipse(New SolidBrush(IIf(LesSats(i).IsOn, Color.Green, Color.Red)), _
+                G.FillEllipse(IIf(LesSats(i).IsOn, Brushes.Green, Brushes.Red), _
                                 New Rectangle(84 + (LesSats(i).Elevation / ElevationMax * 57 * Math.Sin(deg2rad(LesSats(i).Azimuth))), 84 - (LesSats(i).Elevation / ElevationMax * 57 * Math.Cos(deg2rad(LesSats(i).Azimuth))), 8, 8))
-                G.DrawEllipse(New Pen(CType(IIf(LesSats(i).IsOn, Color.DarkGreen, Color.DarkRed), Color)), _
+                G.DrawEllipse(IIf(LesSats(i).IsOn, Pens.DarkGreen, Pens.DarkRed), _
                                 New Rectangle(84 + (LesSats(i).Elevation / ElevationMax * 57 * Math.Sin(deg2rad(LesSats(i).Azimuth))), 84 - (LesSats(i).Elevation / ElevationMax * 57 * Math.Cos(deg2rad(LesSats(i).Azimuth))), 8, 8))
 
                 dessin.DrawTxt(G, 175, 8 + ((i - 1) * 13), LesSats(i).ID, Color.Gray, 5)
-                G.FillRectangle(New SolidBrush(Color.Gray), 194, 14 + ((i - 1) * 13), 90, 5)
+                G.FillRectangle(Brushes.Gray, 194, 14 + ((i - 1) * 13), 90, 5)
                 ' The grey bar is 90 px, so strength 100 fills it and 50 draws 45 px.
-                G.FillRectangle(New SolidBrush(Color.DarkCyan), 194, 14 + ((i - 1) * 13), CInt(0.9 * LesSats(i).SignalStrength), 5)
+                G.FillRectangle(Brushes.DarkCyan, 194, 14 + ((i - 1) * 13), CInt(0.9 * LesSats(i).SignalStrength), 5)
             Next
             ' Pads the list to 12 rows of 13 px. With no satellite (Length 1) all 12 rows are
             ' "??"; past 12 satellites no padding is drawn.
             For c = LesSats.Length To 12
                 dessin.DrawTxt(G, 175, 8 + ((c - 1) * 13), "??", Color.Gray, 5)
-                G.FillRectangle(New SolidBrush(Color.Gray), 194, 14 + ((c - 1) * 13), 90, 5)
+                G.FillRectangle(Brushes.Gray, 194, 14 + ((c - 1) * 13), 90, 5)
             Next
 
             dessin.DrawTxt(G, 300, 10, "Latitude", Color.Gray, 5, , StringAlignment.Far, 135)

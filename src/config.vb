@@ -85,10 +85,10 @@ Public Class config
         '------------------------------------------------------------
 
         Try
-            Dim sEnregistrerXML As Xml.XmlTextWriter = New Xml.XmlTextWriter(pathconfig & ".new", Nothing)
-            sEnregistrerXML.Formatting = System.Xml.Formatting.Indented
-            xml.Save(sEnregistrerXML)
-            sEnregistrerXML.Close()
+            Using sEnregistrerXML As Xml.XmlTextWriter = New Xml.XmlTextWriter(pathconfig & ".new", Nothing)
+                sEnregistrerXML.Formatting = System.Xml.Formatting.Indented
+                xml.Save(sEnregistrerXML)
+            End Using
             If IO.File.Exists(pathconfig) Then
                 IO.File.Delete(pathconfig)
             End If

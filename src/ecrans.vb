@@ -577,6 +577,7 @@ Public Class ecrans
     DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(22))
     Z.DrawZones(G, Color.White)
     G.Dispose()
+    imfr.Dispose()
 
     SaveMe()
   End Sub
@@ -647,6 +648,7 @@ Public Class ecrans
     G.Dispose()
 
     pays.Dispose()
+    imsplash.Dispose()
   End Sub
   ''' <summary>
   ''' Edit screen for the favourite slots. Lparam1 is a slot number counted from 1, and Lparam2 is
@@ -668,6 +670,7 @@ Public Class ecrans
 
     Catch ex As Exception
       MsgBox("Le fichier favoris.xml est introuvable dans le répertoire config. Pocketwind ne pas fonctionner ainsi. Il faut le re-télécharger. Pocketwind va maintenant se fermer.", MsgBoxStyle.Critical, "Fichier manquant")
+      G.Dispose()
       Exit Sub
 
     End Try
@@ -737,6 +740,7 @@ Public Class ecrans
       End If
 
     Next
+    G.Dispose()
     If Lparam2 = "confirmer" Then
       Dim o As New BoxOuiNon(pocketwindV4.langage.BTXT(9), "ouinon")
       ' On YES the whole screen is drawn again with "supprimer", and the first loop then removes
@@ -796,7 +800,9 @@ Public Class ecrans
     Catch ex As Exception
       debugme("XML " & ex.Message)
       MsgBox("Le format des données XML est incorrect. Je ne peux pas dessiner l'écran.", MsgBoxStyle.Critical, "Problème XML")
-
+      G.Dispose()
+      Image100.Dispose()
+      tivimg.Dispose()
       Exit Sub
     End Try
 
@@ -885,6 +891,7 @@ Public Class ecrans
       DrawTxt(G, 240, 132, "Vis. " & prevision & " Km", Color.LightGray, 7, FontStyle.Regular, StringAlignment.Far, 230)
 
 
+      Eyecandy.Dispose()
       Eyecandy = Skin.getskin("lune")
       prevision = VGetXMLvalue(xml, "/root/now/IM")
 
@@ -1425,6 +1432,9 @@ Public Class ecrans
       G.Dispose()
 
     End If
+    v.Dispose()
+    tivimg.Dispose()
+    Skinvent.Dispose()
   End Sub
   Public Sub meteofrancetemp()
     Dim rect As Rectangle
@@ -1503,6 +1513,7 @@ Public Class ecrans
       G.Dispose()
 
     End If
+    v.Dispose()
   End Sub
   ''' <summary>
   ''' Tide table of port Lparam1 from xml\portN.xml: a root with the attribute port holding one
@@ -1559,6 +1570,7 @@ Public Class ecrans
       DrawTxt(G, 0, 100, "le programmeur a encore du travail !", Color.White, 6,,, ScreenWidth)
       DrawTxt(G, 0, 120, lecran & "/" & Lparam1 & "/" & Lparam2, Color.Gray, 5,,, ScreenWidth)
     End If
+    G.Dispose()
   End Sub
   Public Sub airhpvent()
 
@@ -1828,7 +1840,9 @@ Public Class ecrans
   End Function
   Private Sub Wait(ByVal txt As String)
     ' This draws straight onto the form, not into BMP.
-    dessin.DrawTitreHilight(Form1.CreateGraphics, 0, 0, 480, txt)
+    Using gTitre As Graphics = Form1.CreateGraphics
+      dessin.DrawTitreHilight(gTitre, 0, 0, 480, txt)
+    End Using
   End Sub
   ''' <summary>
   ''' A missing attribute gives "". Commas become SeparateurDecimal, unlike VGetXMLvalue, which

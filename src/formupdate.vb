@@ -81,6 +81,7 @@ Public Class formupdate
                 If s1 = "OK" Then
                     infos.Text = "Version à jour !"
                     Bcheck.Visible = True
+                    Bcheck.Enabled = True
                 Else
                     infos.Text = "Votre version est " & _
                     System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString

@@ -305,7 +305,9 @@ Public Class init
     End Sub
     Public Sub InitInfo(ByVal txt As String)
         debugme("init : " & txt)
-        dessin.DrawTitreHilight(Form1.CreateGraphics, 0, 0, 480, txt)
+        Using gTitre As Graphics = Form1.CreateGraphics
+            dessin.DrawTitreHilight(gTitre, 0, 0, 480, txt)
+        End Using
     End Sub
 
 

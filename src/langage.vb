@@ -12,7 +12,7 @@ Module langage
     ''' DatePart with Monday first gives 1 to 7, so Sunday sits at both 0 and 7.
     ''' </summary>
     Private Jours As String(,) = New String(,) {{"Dimanche", "Lundi", "Mardi", "Mercredi", "Jeudi", "Vendredi", "Samedi", "Dimanche"}, {"Sunday", "Monday", "Tuesday", "Wednesday", "Thursday", "Friday", "Saturday", "Sunday"}, {"Domingo", "Lunes", "Martes", "Miércoles", "Jueves", "Viernes", "Sábado", "Domingo"}, {"Sonntag", "Montag", "Dienstag", "Mittwoch", "Donnerstag", "Freitag", "Samstag", "Sonntag"}}
-    Private Mois As String(,) = New String(,) {{"janvier", "février", "mars", "avril", "mai", "juin", "juillet", "aout", "septembre", "octobre", "novembre", "décembre"}, {"january", "february", "march", "april", "may", "june", "july", "august", "september", "october", "november", "december"}, {"Enero", "Febrero", "Marzo", "Abril", "May", "Junio", "Julio", "Agosto", "Septiembre", "Octubre", "Noviembre", "Diciembre"}, {"Januar", "Februar", "März", "April", "könnte", "June", "Juli", "August", "September", "Oktober", "November", "Dezember"}}
+    Private Mois As String(,) = New String(,) {{"janvier", "février", "mars", "avril", "mai", "juin", "juillet", "aout", "septembre", "octobre", "novembre", "décembre"}, {"january", "february", "march", "april", "may", "june", "july", "august", "september", "october", "november", "december"}, {"Enero", "Febrero", "Marzo", "Abril", "Mayo", "Junio", "Julio", "Agosto", "Septiembre", "Octubre", "Noviembre", "Diciembre"}, {"Januar", "Februar", "März", "April", "Mai", "Juni", "Juli", "August", "September", "Oktober", "November", "Dezember"}}
 
     ReadOnly Property TXT(ByVal numero As Integer) As String
         Get

@@ -233,6 +233,8 @@ Public Class liste
     Private Sub MakeListe()
 
         debugme("liste makeliste")
+        ' The bitmap of the previous level is released before the new one is built.
+        If Not BMPliste Is Nothing Then BMPliste.Dispose()
 
         '*** Construit la feuille en mémoire
         If LevelTotal = 0 Then                      'pas de liste
@@ -325,7 +327,9 @@ Public Class liste
         GradientFill.Fill(G, New Rectangle(10, Y + 15, 20, 20), Color.Orange, Color.Yellow, GradientFill.FillDirection.TopToBottom)
 
         Dim Largeur() As String
-        G.DrawLine(New Pen(Color.FromArgb(50, 50, 50)), 0, Y + HZone - 1, Lliste, Y + HZone - 1)
+        Using crayon As New Pen(Color.FromArgb(50, 50, 50))
+            G.DrawLine(crayon, 0, Y + HZone - 1, Lliste, Y + HZone - 1)
+        End Using
         ' Every node must carry the display attribute for the current level. A text like
         ' "Name@Detail" is drawn as a title and a smaller subtitle, and anything after a second @
         ' is not shown.

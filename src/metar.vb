@@ -21,8 +21,8 @@ Public Class metar
     End Structure
 
     ''' <summary>
-    ''' French 16-point compass, so O is west. It is indexed by Int(degrees / 22.5), which
-    ''' truncates: 270 gives 12, "O", and 20 gives 0, "N". The repeated "N" at index 16 covers 360.
+    ''' French 16-point compass, so O is west. It is indexed by CInt(degrees / 22.5), the nearest
+    ''' point: 270 gives 12, "O", 80 gives 4, "E", and 350 gives 16, the repeated "N".
     ''' </summary>
     Dim Secteurs() As String = {"N", "NNE", "NE", "ENE", "E", "ESE", _
         "SE", "SSE", "S", "SSO", "SO", "OSO", "O", _
@@ -130,7 +130,7 @@ Public Class metar
                                 If Mid(ElementMeteo, 1, 3) = "VRB" Then
                                     ResultString = ResultString & vbCrLf & "Vent variable "
                                 Else
-                                    ResultString = ResultString & vbCrLf & "Vent de secteur " & Secteurs(Int(Mid(ElementMeteo, 1, 3) / 22.5))
+                                    ResultString = ResultString & vbCrLf & "Vent de secteur " & Secteurs(CInt(Mid(ElementMeteo, 1, 3) / 22.5))
                                     ResultString = ResultString & " (" & Mid(ElementMeteo, 1, 3) & "°)"
                                 End If
                                 ' Speed is the two characters after the direction, and the gust is
@@ -150,9 +150,9 @@ Public Class metar
                             End If
                         Case 5
                             If Len(ElementMeteo) = 7 And Mid(ElementMeteo, 4, 1) = "V" Then
-                                ResultString = ResultString & " et tournant de " & Secteurs(Int(Mid(ElementMeteo, 1, 3) / 22.5))
+                                ResultString = ResultString & " et tournant de " & Secteurs(CInt(Mid(ElementMeteo, 1, 3) / 22.5))
                                 ResultString = ResultString & " (" & Mid(ElementMeteo, 1, 3) & "°)"
-                                ResultString = ResultString & " à " & Secteurs(Int(Mid(ElementMeteo, 5) / 22.5))
+                                ResultString = ResultString & " à " & Secteurs(CInt(Mid(ElementMeteo, 5) / 22.5))
                                 ResultString = ResultString & " (" & Mid(ElementMeteo, 5) & "°)"
                             Else
                                 ' The token is not a variation group. Stepping j back hands it to
@@ -348,16 +348,16 @@ Public Class metar
                         End If
                     Case 3
                         ' The unit label for speed and gust depends only on whether KT appears in
-                        ' the token.
+                        ' the token; otherwise it is MPS, metres per second.
                         If InStr(ElementMeteo, "KT") Then
                             Mois = " noeuds"
                         Else
-                            Mois = " miles"
+                            Mois = " m/s"
                         End If
                         If Mid(ElementMeteo, 1, 3) = "VRB" Then
                             ResultString = ResultString & "Vent variable "
                         Else
-                            ResultString = ResultString & "Vent de secteur " & Secteurs(Int(Mid(ElementMeteo, 1, 3) / 22.5))
+                            ResultString = ResultString & "Vent de secteur " & Secteurs(CInt(Mid(ElementMeteo, 1, 3) / 22.5))
                             ResultString = ResultString & " (" & Mid(ElementMeteo, 1, 3) & "°)"
                         End If
 
@@ -371,9 +371,9 @@ Public Class metar
                         Mois = ""
                     Case 4
                         If Len(ElementMeteo) = 7 And Mid(ElementMeteo, 4, 1) = "V" Then
-                            ResultString = ResultString + " et tournant " & "de " & Secteurs(Int(Mid(ElementMeteo, 1, 3) / 22.5))
+                            ResultString = ResultString + " et tournant " & "de " & Secteurs(CInt(Mid(ElementMeteo, 1, 3) / 22.5))
                             ResultString = ResultString + " (" & Mid(ElementMeteo, 1, 3) & "°)"
-                            ResultString = ResultString + " à " & Secteurs(Int(Mid(ElementMeteo, 5) / 22.5))
+                            ResultString = ResultString + " à " & Secteurs(CInt(Mid(ElementMeteo, 5) / 22.5))
                             ResultString = ResultString + " (" & Mid(ElementMeteo, 5) & "°)"
                         Else
                             j = j - 1
@@ -747,12 +747,12 @@ Public Class metar
         root.InsertBefore(elAero, root.FirstChild)
         Try
             ' The new file replaces the old one only once it is written.
-            Dim xmltw As New System.Xml.XmlTextWriter(xmlpath & ".new", Nothing)
-            With xmltw
-                .Formatting = System.Xml.Formatting.Indented
-            End With
-            xmldoc.Save(xmltw)
-            xmltw.Close()
+            Using xmltw As New System.Xml.XmlTextWriter(xmlpath & ".new", Nothing)
+                With xmltw
+                    .Formatting = System.Xml.Formatting.Indented
+                End With
+                xmldoc.Save(xmltw)
+            End Using
             If (System.IO.File.Exists(xmlpath)) Then
                 System.IO.File.Delete(xmlpath)
             End If

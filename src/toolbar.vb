@@ -129,9 +129,9 @@ Public Class toolbar
                 RaiseEvent MenuDown(MenuActif)
 
                 ' The tab index rounds down: with a 480-pixel background at scale 1 each tab is 96
-                ' wide, so X = 200 gives Int(199 / 96) = 2. X = 0 gives -1, which the next line
-                ' clamps to 0.
-                If MenuActif <> Int((e.X - 1) / (BMPfond.Width * ScreenScale / NBcases)) Then
+                ' wide, so X = 200 gives Int(199 / 96) = 2. X = 0 gives -1, which is clamped to 0
+                ' before it is compared and kept.
+                If MenuActif <> Math.Max(Int((e.X - 1) / (BMPfond.Width * ScreenScale / NBcases)), 0) Then
                     MenuActif = Int((e.X - 1) / (BMPfond.Width * ScreenScale / NBcases))
                     If MenuActif < 0 Then MenuActif = 0
 

@@ -42,10 +42,10 @@ Public Class xmlfile
         Try
             ' Formate le fichier ; the new file replaces the old one only once it is written, so
             ' a failure leaves the old file at LocalPath.
-            Dim writ As New Xml.XmlTextWriter(LocalPath & ".new", Nothing)
-            writ.Formatting = Xml.Formatting.Indented
-            XmlDoc.Save(writ)
-            writ.Close()
+            Using writ As New Xml.XmlTextWriter(LocalPath & ".new", Nothing)
+                writ.Formatting = Xml.Formatting.Indented
+                XmlDoc.Save(writ)
+            End Using
             If IO.File.Exists(LocalPath) Then
                 IO.File.Delete(LocalPath)
             End If

@@ -56,15 +56,19 @@ Public Class zones
 
     Public Sub DrawZones(ByVal Cible As Graphics, ByVal Couleur As Color)
         Dim zz As ZoneClickable
-        For Each zz In Me.ZonesClick
-            ' Zones are drawn divided by Echelle, not by ScreenScale.
-            Cible.DrawRectangle(New Pen(Couleur), New Rectangle(CInt(zz.zone.X / Echelle), CInt(zz.zone.Y / Echelle), CInt(zz.zone.Width / Echelle), CInt(zz.zone.Height / Echelle)))
-        Next
+        Using crayon As New Pen(Couleur)
+            For Each zz In Me.ZonesClick
+                ' Zones are drawn divided by Echelle, not by ScreenScale.
+                Cible.DrawRectangle(crayon, New Rectangle(CInt(zz.zone.X / Echelle), CInt(zz.zone.Y / Echelle), CInt(zz.zone.Width / Echelle), CInt(zz.zone.Height / Echelle)))
+            Next
+        End Using
     End Sub
 
     Public Sub AddRect(ByVal Cible As Graphics, ByVal R As Rectangle, ByVal EcranCible As String, ByVal Param As String, ByVal Couleur As Color, ByVal ShowContour As Boolean)
         If ShowContour Then
-            Cible.DrawRectangle(New Pen(Couleur), R)
+            Using crayon As New Pen(Couleur)
+                Cible.DrawRectangle(crayon, R)
+            End Using
         End If
 
         Dim zonetmp As New ZoneClickable
