@@ -17,7 +17,7 @@ Public Class DemarrageTests
         Z.Clear()
         Dim bmp As New Bitmap(480, 800)
         Call New ecrans(bmp, "langage", "", "").langage()
-        Dim zone As Integer = Z.GetCliked(300, 260)
+        Dim zone As Integer = Z.GetClicked(300, 260)
         Assert.Equal("3", Z(zone).Param1)
         Assert.Equal("choisir", Z(zone).Param2)
 
@@ -39,14 +39,14 @@ Public Class DemarrageTests
         Assert.Equal("Villes", m(1))
         Assert.True(File.Exists(Path.Combine(d, "generated", "menu4.png")))
         m.DefineZones(2)
-        Dim metar As Integer = Z.GetCliked(240, 100)
+        Dim metar As Integer = Z.GetClicked(240, 100)
         Assert.Equal("metar", Z(metar).ecran)
         Assert.Equal("K", Z(metar).Mode)
         m.DefineZones(3)
-        Dim cartes As Integer = Z.GetCliked(240, 100)
+        Dim cartes As Integer = Z.GetClicked(240, 100)
         Assert.Equal("meteofrance", Z(cartes).ecran)
         Assert.Equal("0", Z(cartes).Param1)
-        Assert.Equal(0, Z.GetCliked(240, 700))
+        Assert.Equal(0, Z.GetClicked(240, 700))
     End Sub
 
     ''' <summary>

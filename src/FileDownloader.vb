@@ -77,7 +77,7 @@ Public Class FileDownloader
         Return Math.Round(Pourcentage, decimales)
     End Function
 
-    Public Function XXIsConnected() As Boolean
+    Public Function IsConnected() As Boolean
         Return connexionmanager.IsConnected
     End Function
 

@@ -1022,14 +1022,14 @@ Partial Public Class Form1
 
             Case Modes.NORMAL
                 If Not IsSliding Then
-                    ZoneDown = Z.GetCliked(e.X, e.Y)
+                    ZoneDown = Z.GetClicked(e.X, e.Y)
                 End If
 
             Case Modes.LISTE
                 TheListe.Vitesse = 0
                 ' Zones in list mode use list coordinates. The scroll offset is scaled by Echelle
                 ' and taken off the touch position to match.
-                ZoneDown = Z.GetCliked(e.X, CInt(e.Y - TheListe.Y * Echelle))
+                ZoneDown = Z.GetClicked(e.X, CInt(e.Y - TheListe.Y * Echelle))
 
             Case Modes.TEXTE
                 LeTexte.Vitesse = 0
@@ -1083,11 +1083,11 @@ Partial Public Class Form1
                     End If
                     fTimer.Enabled = True
                 ElseIf ZoneDown > 0 Then
-                    ZoneUp = Z.GetCliked(e.X, e.Y)
+                    ZoneUp = Z.GetClicked(e.X, e.Y)
                     ' A tap counts only when press and release fall in the same zone, so sliding
                     ' off a zone cancels it.
                     If ZoneDown = ZoneUp Then
-                        MiniVribrate()
+                        MiniVibrate()
                         Sound.Play("click")
                         IsMenuOn = False
                         DirSlide = CType(Z(ZoneUp).SlideSens, directions)
@@ -1124,7 +1124,7 @@ Partial Public Class Form1
                 ' A list item is activated only when the list is nearly still (speed under 2).
                 ' Otherwise the release starts a fling.
                 If Math.Abs(TheListe.Vitesse) < 2 And ZoneDown > 0 Then
-                    If ZoneDown > 0 And ZoneDown = Z.GetCliked(e.X, CInt(e.Y - TheListe.Y * Echelle)) Then
+                    If ZoneDown > 0 And ZoneDown = Z.GetClicked(e.X, CInt(e.Y - TheListe.Y * Echelle)) Then
                         Sound.Play("click")
                         TheListe.TestClick(ZoneDown)
                     End If
@@ -1458,7 +1458,7 @@ Partial Public Class Form1
             Exit Sub
         End If
         IsPreviewOn = False
-        MiniVribrate()
+        MiniVibrate()
         Sound.Play("menu")
         ' Menu 0 means no menu page is selected, so the home screen is shown.
         If menu > 0 Then
@@ -1503,7 +1503,7 @@ Partial Public Class Form1
         If mouselocked Then
             Exit Sub
         End If
-        MiniVribrate()
+        MiniVibrate()
         debugme("tb_clicked " & bouton.ToString)
         Select Case Mode
             Case Modes.LISTE

@@ -342,7 +342,7 @@ Public Class Xgps
         ' A new downloader per request; downloader_Completed disposes it.
         downloader = New FileDownloader(False)
 
-        If downloader.XXIsConnected Then debugme("Connexion effectuée !") Else debugme("Connexion a internet KO")
+        If downloader.IsConnected Then debugme("Connexion effectuée !") Else debugme("Connexion a internet KO")
 
         With downloader
             .fini = False

@@ -98,7 +98,7 @@ Partial Public Class clavier
                     End Select
 
 
-                    MiniVribrate()
+                    MiniVibrate()
                     RaiseEvent ToucheChanged()
                 End If
             End If

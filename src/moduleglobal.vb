@@ -149,7 +149,7 @@ Module moduleglobal
     ''' Only acts when vibration is enabled. It blocks the calling thread for 20 ms between
     ''' switching on and off.
     ''' </summary>
-    Public Sub MiniVribrate()
+    Public Sub MiniVibrate()
 
         If Configuration.vibreur = True Then
             SetVibrate(NotifyLedStatus.BLINK)

@@ -86,7 +86,7 @@ Public Class zones
         Me.ZonesClick.Add(zonetmp)
     End Sub
 
-    Public Function GetCliked(ByVal X As Integer, ByVal Y As Integer) As Integer
+    Public Function GetClicked(ByVal X As Integer, ByVal Y As Integer) As Integer
         For Each z As ZoneClickable In Me.ZonesClick
             ' Edges are excluded: with X = 10 and Width = 20, only X 11 to 29 hits. On overlap the
             ' zone added first wins.
