@@ -99,9 +99,9 @@ Partial Public Class Form1
         If Configuration.Autodcnx Then
             ConnexionManager.Disconnect()
         End If
-        Dim aa As New config
-        aa.Nettoyage(True, True, 2)
-        aa = Nothing
+        Dim cfg As New config
+        cfg.Nettoyage(True, True, 2)
+        cfg = Nothing
     End Sub
 
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -109,8 +109,8 @@ Partial Public Class Form1
         ' The form covers the screen, as a top-level form does on the device.
         Me.Location = Screen.PrimaryScreen.WorkingArea.Location
         Me.ClientSize = Screen.PrimaryScreen.WorkingArea.Size
-        Dim a As New init
-        a = Nothing
+        Dim demarrage As New init
+        demarrage = Nothing
 
         attr.SetColorKey(CouleurFond, CouleurFond)
 
@@ -949,9 +949,9 @@ Partial Public Class Form1
             unlockmouse()
         ElseIf fTimer.Interval = 1002 Then
             lockmouse(True)
-            Dim aa As New config
-            aa.SaveConfig("internal", "langue", "numero", CStr(LangageCourant))
-            aa = Nothing
+            Dim cfg As New config
+            cfg.SaveConfig("internal", "langue", "numero", CStr(LangageCourant))
+            cfg = Nothing
             langage.initlangage()
             fTimer.Interval = 1003
         ElseIf fTimer.Interval = 1003 Then

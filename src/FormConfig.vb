@@ -120,10 +120,10 @@ Public Class FormConfig
 
 
         ' This runs whether or not the file was found or written.
-        Dim TACHE As config
-        TACHE = New config
-        TACHE.Nettoyage(True, True, -1)
-        TACHE = Nothing
+        Dim cfg As config
+        cfg = New config
+        cfg.Nettoyage(True, True, -1)
+        cfg = Nothing
         Me.Close()
     End Sub
 

@@ -61,11 +61,11 @@ Public Class FormRegister
                         UserLicence = TextSerial.Text
 
 
-                        Dim myini As New config
-                        myini.SaveConfig("internal", "user", "email", TextEmail.Text)
-                        myini.SaveConfig("internal", "user", "licence", TextSerial.Text)
-                        myini.SaveConfig("internal", "user", "id", UserDevice)
-                        myini = Nothing
+                        Dim cfg As New config
+                        cfg.SaveConfig("internal", "user", "email", TextEmail.Text)
+                        cfg.SaveConfig("internal", "user", "licence", TextSerial.Text)
+                        cfg.SaveConfig("internal", "user", "id", UserDevice)
+                        cfg = Nothing
 
                         Me.Visible = False
 

@@ -19,7 +19,6 @@ Module dessin
         End If
         Dim rec As Rectangle = New Rectangle(X, Y, Largeur, HauteurTexte)
         Dim txtformat As StringFormat = New StringFormat(Drawing.StringFormatFlags.NoClip)
-        Dim centprojrms As StringFormat = New StringFormat(txtformat)
 
         If Hauteur = 0 Then
             txtformat.LineAlignment = StringAlignment.Near
@@ -175,7 +174,7 @@ Module dessin
         DrawTxt(Cible, 30, 119, Question, Color.Black, 7, FontStyle.Regular, StringAlignment.Center, img.Width - 20)
         gx.Dispose()
         img.Dispose()
-        img = New Bitmap(Int(205), 50)
+        img = New Bitmap(205, 50)
         gx = Graphics.FromImage(img)
         gx.Clear(Color.Red)
         DrawAlpha(Cible, img, 127, 30, 289 - img.Height)

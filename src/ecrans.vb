@@ -1622,7 +1622,7 @@ Public Class ecrans
           Airportinfos(2, i) = noeud.Attributes("ville").Value
           Airportinfos(3, i) = noeud.Attributes("vent").Value
           Airportinfos(4, i) = noeud.Attributes("temperature").Value
-          i = (i + 1)
+          i += 1
         End If
       Next
 

@@ -66,26 +66,26 @@ Public Class formupdate
         If Mode = "CHECK" Then
 
             Dim sr As System.IO.StreamReader
-            Dim s1 As String
+            Dim reponse As String
             Dim fichier As String
             fichier = cheminCourant & "\config\version.txt"
 
-            s1 = ""
+            reponse = ""
             If System.IO.File.Exists(fichier) = True Then
 
                 sr = New System.IO.StreamReader(fichier)
-                s1 = sr.ReadToEnd
+                reponse = sr.ReadToEnd
                 sr.Close()
                 System.IO.File.Delete(fichier)
 
-                If s1 = "OK" Then
+                If reponse = "OK" Then
                     infos.Text = "Version à jour !"
                     Bcheck.Visible = True
                     Bcheck.Enabled = True
                 Else
                     infos.Text = "Votre version est " & _
                     System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
-                    infos.Text &= ". Une nouvelle version " & s1 & " est disponible. " & _
+                    infos.Text &= ". Une nouvelle version " & reponse & " est disponible. " & _
                     "Pour lancer le téléchargement et l'installation, cliquez sur le bouton UPDATE."
                     Bupdate.Visible = True
                     Bcheck.Visible = False

@@ -287,7 +287,7 @@ Public Class init
         Dim i As Integer = PlatformIDOffset
         While (i < (PlatformIDOffset + PlatformIDSize))
             DeviceId.Append(String.Format("{0:X2}", OutputBuffer(i)))
-            Math.Max(System.Threading.Interlocked.Increment(i), i - 1)
+            i += 1
         End While
         Return DeviceId.ToString()
     End Function

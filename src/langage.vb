@@ -47,7 +47,7 @@ Module langage
         Return Configs.Item(numero)
     End Function
     Public Sub initlangage()
-        Dim pLF As New xmlfile
+        Dim fichierLangue As New xmlfile
         Dim xmlnew As New Xml.XmlDocument
         Dim node As Xml.XmlNodeList
         Dim child1 As Xml.XmlNode
@@ -55,19 +55,19 @@ Module langage
         Dim child3 As Xml.XmlNode
         Dim langval As String = ""
         Select Case moduleglobal.LangageCourant
-            Case 1
+            Case Constantes.enumlangage.langage_francais
                 langval = "FR"
-            Case 2
+            Case Constantes.enumlangage.langage_americain
                 langval = "US"
-            Case 3
+            Case Constantes.enumlangage.langage_espagnol
                 langval = "ES"
-            Case 4
+            Case Constantes.enumlangage.langage_allemand
                 langval = "DE"
         End Select
         ' Strings are stored in file order with no key, so numero is a position; an entry lacking
         ' the current language tag shifts every later index in its list.
-        If pLF.load("\config\langage.xml") = True Then
-            xmlnew = pLF.getxml
+        If fichierLangue.load("\config\langage.xml") = True Then
+            xmlnew = fichierLangue.getxml
             node = xmlnew.DocumentElement.GetElementsByTagName("texte")
             For Each child1 In node
                 For Each child2 In child1.ChildNodes
