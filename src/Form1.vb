@@ -688,7 +688,7 @@ Partial Public Class Form1
                     Dim doc As New XmlDocument
                     Dim codes As String = ""
                     Dim AuMoinsUn As Boolean = False
-                    doc = CType(fichierXml.getxml, XmlDocument)
+                    doc = fichierXml.getxml
                     Dim favoris As XmlNodeList = doc.DocumentElement.GetElementsByTagName("favori")
                     Dim favori As XmlNode
                     Dim numero As Integer
@@ -1185,21 +1185,21 @@ Partial Public Class Form1
                     End If
                 Else
                     If DirSlide = directions.Droite Then
-                        Xanim = CType(e.X - SlideX, Integer)
+                        Xanim = e.X - SlideX
                         ' Clamping keeps a drag from moving the screen past its start in the
                         ' opposite direction.
                         If Xanim <= 0 Then Xanim = 0
                         ReDraw()
                     ElseIf DirSlide = directions.Gauche Then
-                        Xanim = CType(e.X - SlideX, Integer)
+                        Xanim = e.X - SlideX
                         If Xanim >= 0 Then Xanim = 0
                         ReDraw()
                     ElseIf DirSlide = directions.Haut Then
-                        Yanim = CType(e.Y - SlideY, Integer)
+                        Yanim = e.Y - SlideY
                         If Yanim >= 0 Then Yanim = 0
                         ReDraw()
                     ElseIf DirSlide = directions.Bas Then
-                        Yanim = CType(e.Y - SlideY, Integer)
+                        Yanim = e.Y - SlideY
                         If Yanim <= 0 Then Yanim = 0
                         ReDraw()
                     End If
@@ -1207,9 +1207,9 @@ Partial Public Class Form1
 
             Case Modes.LISTE
                 ' Moves of 10 px or less are ignored, so a tap survives small finger jitter.
-                If Math.Abs(CType(Oy - e.Y, Integer)) > 10 Then
-                    TheListe.Vitesse = CType(e.Y - Oy, Integer)
-                    TheListe.Y = TheListe.Y + CType(e.Y - Oy, Integer)
+                If Math.Abs(Oy - e.Y) > 10 Then
+                    TheListe.Vitesse = e.Y - Oy
+                    TheListe.Y = TheListe.Y + (e.Y - Oy)
                     Oy = e.Y
                     ReDraw()
                 End If
@@ -1222,9 +1222,9 @@ Partial Public Class Form1
                 Chrono = Environment.TickCount
 
             Case Modes.TEXTE
-                If Math.Abs(CType(Oy - e.Y, Integer)) > 10 Then
-                    LeTexte.Vitesse = CType(e.Y - Oy, Integer)
-                    LeTexte.Y = LeTexte.Y + CType(e.Y - Oy, Integer)
+                If Math.Abs(Oy - e.Y) > 10 Then
+                    LeTexte.Vitesse = e.Y - Oy
+                    LeTexte.Y = LeTexte.Y + (e.Y - Oy)
                     Oy = e.Y
                     ReDraw()
                 End If
@@ -1234,8 +1234,8 @@ Partial Public Class Form1
                 Chrono = Environment.TickCount
 
             Case Modes.ZOOM
-                Photo.X = Photo.X + CType(e.X - Ox, Integer)
-                Photo.Y = Photo.Y + CType(e.Y - Oy, Integer)
+                Photo.X = Photo.X + (e.X - Ox)
+                Photo.Y = Photo.Y + (e.Y - Oy)
                 If Photo.X > 0 Then Photo.X = 0
                 If Photo.Y > 0 Then Photo.Y = 0
                 ' The photo pans only inside the screen. For example, a 600 px wide image at zoom

@@ -110,7 +110,7 @@ Public Class ecrans
           ' with 15 "/" fields. Pieces 2 to 6 are the five days, with 17 fields each. Pieces 7
           ' onward are one hour each, with 10 fields. A record with fewer pieces or fields throws
           ' in this loop; only the file read above sits in a Try.
-          Dim array() As String = CType(arrayCodes(NombreCode), String).Split("{")
+          Dim array() As String = arrayCodes(NombreCode).Split("{")
           arrayjours = array(1).Split("/")
 
 
@@ -317,7 +317,7 @@ Public Class ecrans
         Next
 
       End If
-      XMLf1 = CType(xml.getxml, XmlDocument)
+      XMLf1 = xml.getxml
       Dim nodeListfavori As XmlNodeList
       nodeListfavori = XMLf1.DocumentElement.GetElementsByTagName("favori")
 
@@ -347,12 +347,12 @@ Public Class ecrans
 
               End If
 
-              Xmld = CType(xml.getxml, XmlDocument)
+              Xmld = xml.getxml
               ' Slots count from 1, two per row. Slot 3 gives row 2, column 1, so Xcentre = 5 and
               ' Ycentre = 180 before the 7 px shift below.
               Ycentre = CType(Int((Noposition - 1) / 2) + 1, Integer)
 
-              Xcentre = CInt(Noposition - (Ycentre - 1) * 2)
+              Xcentre = Noposition - (Ycentre - 1) * 2
               Xcentre = (Xcentre - 1) * 240 + 5
               Ycentre = (Ycentre - 1) * 145 + 35
               If viewfiveday Then
@@ -472,7 +472,7 @@ Public Class ecrans
                   SecteurVent = VGetXMLvalue(Xmld, "/root/now/S")
                   If SecteurVent <> "" Then
                     rect = GetRectangleVent(SecteurVent, vitent)
-                    Dim rect2 As New Rectangle(CInt(Xcentre + 120 - 30), CInt(Ycentre + 90 - 30), 60, 60)
+                    Dim rect2 As New Rectangle(Xcentre + 120 - 30, Ycentre + 90 - 30, 60, 60)
                     G.DrawImage(vent, rect2, rect.Left, rect.Top, rect.Width, rect.Height, GraphicsUnit.Pixel, attr)
                   End If
 
@@ -708,7 +708,7 @@ Public Class ecrans
       ' Two 240 px columns per row, with rows 150 px tall from y = 35. Slot index 3 gives x = 240,
       ' y = 185.
       Dim py As Integer = CType(Int((i - 0) / 2) + 1, Integer)
-      Dim px As Integer = CType(i + 1 - (py - 1) * 2, Integer)
+      Dim px As Integer = i + 1 - (py - 1) * 2
       px = (px - 1) * 240
       py = (py - 1) * 150 + 35
 
@@ -1174,7 +1174,7 @@ Public Class ecrans
     If xml.load("\xml\airfrance.xml") Then
       Dim XMLf1 As New XmlDocument
 
-      XMLf1 = CType(xml.getxml, XmlDocument)
+      XMLf1 = xml.getxml
 
       Dim nodeListregion As XmlNodeList
       nodeListregion = XMLf1.DocumentElement.GetElementsByTagName("region")
@@ -1250,7 +1250,7 @@ Public Class ecrans
       Image100HD = Skin.getskin("vent")
 
       Dim XMLf1 As New XmlDocument
-      XMLf1 = CType(xml.getxml, XmlDocument)
+      XMLf1 = xml.getxml
       Dim nodeListregion As XmlNodeList
       nodeListregion = XMLf1.DocumentElement.GetElementsByTagName("region")
 
@@ -1269,7 +1269,7 @@ Public Class ecrans
             noposition = noposition + 1
             Ycentre = CType(Int((noposition - 1) / 3) + 1, Integer)
 
-            Xcentre = CInt(noposition - (Ycentre - 1) * 3)
+            Xcentre = noposition - (Ycentre - 1) * 3
             Xcentre = Xcentre * 160 - 80
             Ycentre = (Ycentre - 1) * 155 + 35
             DrawBox("box", G, (Xcentre - 80) + 5, Ycentre, 150, 150)
@@ -1291,7 +1291,7 @@ Public Class ecrans
             prevision = GetAttribut(noeud, "secteur")
 
             If Not prevision = "" And Not vitess = "" Then
-              rect = New Rectangle(CInt(Xcentre - 30), Ycentre + 40, 60, 60)
+              rect = New Rectangle(Xcentre - 30, Ycentre + 40, 60, 60)
 
               Dim rect2 As Rectangle = GetRectangleVent(prevision, vitess)
 
@@ -1526,7 +1526,7 @@ Public Class ecrans
     G.Clear(CouleurFond)
     Dim xml As New xmlfile
     If xml.load("\xml\port" & Lparam1 & ".xml") Then
-      Dim XMLf1 As XmlDocument = CType(xml.getxml, XmlDocument)
+      Dim XMLf1 As XmlDocument = xml.getxml
       DrawTitre(G, 0, 0, 480, GetAttribut(XMLf1.DocumentElement, "port"))
       Dim Y As Integer = 40
       Dim jour As String = ""
@@ -1663,10 +1663,10 @@ Public Class ecrans
 
           If champdetri = 3 Then
 
-            DrawTxt(G, 10, CType((i - 1) * 30 + 73, Integer), "(" & CStr(Airportinfos(champdetri, i)) & " " & unite & " )", CouleurVent(CStr(Airportinfos(champdetri, i))), 6, FontStyle.Regular, StringAlignment.Far, ScreenWidth - 20, 30)
+            DrawTxt(G, 10, (i - 1) * 30 + 73, "(" & CStr(Airportinfos(champdetri, i)) & " " & unite & " )", CouleurVent(CStr(Airportinfos(champdetri, i))), 6, FontStyle.Regular, StringAlignment.Far, ScreenWidth - 20, 30)
           Else
 
-            DrawTxt(G, 10, CType((i - 1) * 30 + 73, Integer), "(" & CStr(Airportinfos(champdetri, i)) & " " & unite & " )", CouleurTemp(CStr(Airportinfos(champdetri, i))), 6, FontStyle.Regular, StringAlignment.Far, ScreenWidth - 20, 30)
+            DrawTxt(G, 10, (i - 1) * 30 + 73, "(" & CStr(Airportinfos(champdetri, i)) & " " & unite & " )", CouleurTemp(CStr(Airportinfos(champdetri, i))), 6, FontStyle.Regular, StringAlignment.Far, ScreenWidth - 20, 30)
           End If
         End If
 
@@ -1717,7 +1717,7 @@ Public Class ecrans
     Dim fnom As String
     If InStr(code, "FR") = 1 Then fnom = "\config\historique.xml" Else fnom = "\config\historiquew.xml"
     If xml.load(fnom) Then
-      xmlH = CType(xml.getxml, XmlDocument)
+      xmlH = xml.getxml
     Else
       ' With no history file, a fresh root is created carrying the current time.
       xmlH.LoadXml("<root date='" & Now & "'></root>")

@@ -6,13 +6,13 @@ Public Class xmlfile
     Dim doc As New Xml.XmlDocument
     Dim LocalPath As String
 
-    ReadOnly Property getxml()
+    ReadOnly Property getxml() As XmlDocument
         Get
             Return doc
         End Get
     End Property
 
-    ReadOnly Property getfilename()
+    ReadOnly Property getfilename() As String
         Get
             Return LocalPath
         End Get
