@@ -643,16 +643,16 @@ Partial Public Class Form1
             Case "bulletins"
                 ' Hard-coded map areas in 480x800 design coordinates. The third argument is the
                 ' code passed to the "bulletin" screen.
-                Z.AddZone(New Rectangle(202, 63, 55, 54), "bulletin", "1310", "Belgique - Somme", 1, "E", "")
-                Z.AddZone(New Rectangle(90, 120, 142, 36), "bulletin", "1320", "Somme - Cap de la Hague", 1, "E", "")
-                Z.AddZone(New Rectangle(24, 160, 119, 57), "bulletin", "1330", "Cap de la Hague - Penmarc'h", 1, "E", "")
-                Z.AddZone(New Rectangle(54, 221, 107, 65), "bulletin", "1340", "Penmarc'h - l'Anse", 1, "E", "")
-                Z.AddZone(New Rectangle(102, 290, 51, 122), "bulletin", "1350", "l'Anse - Espagne", 1, "E", "")
-                Z.AddZone(New Rectangle(254, 388, 47, 71), "bulletin", "1360", "Cerbère - Camargue", 1, "E", "")
-                Z.AddZone(New Rectangle(304, 384, 73, 47), "bulletin", "1370", "Camargue - Saint Raphael", 1, "E", "")
-                Z.AddZone(New Rectangle(380, 356, 37, 50), "bulletin", "1380", "Saint Raphael - Menton", 1, "E", "")
-                Z.AddZone(New Rectangle(424, 414, 43, 82), "bulletin", "1390", "Corse", 1, "E", "")
-                Z.AddZone(New Rectangle(304, 434, 103, 52), "bulletin", "GDLG_MED_OCC", "Méditerranée Large", 1, "E", "")
+                Z.AddZone(New Rectangle(202, 63, 55, 54), "bulletin", "1310", "Belgique - Somme", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(90, 120, 142, 36), "bulletin", "1320", "Somme - Cap de la Hague", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(24, 160, 119, 57), "bulletin", "1330", "Cap de la Hague - Penmarc'h", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(54, 221, 107, 65), "bulletin", "1340", "Penmarc'h - l'Anse", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(102, 290, 51, 122), "bulletin", "1350", "l'Anse - Espagne", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(254, 388, 47, 71), "bulletin", "1360", "Cerbère - Camargue", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(304, 384, 73, 47), "bulletin", "1370", "Camargue - Saint Raphael", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(380, 356, 37, 50), "bulletin", "1380", "Saint Raphael - Menton", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(424, 414, 43, 82), "bulletin", "1390", "Corse", directions.Gauche, "E", "")
+                Z.AddZone(New Rectangle(304, 434, 103, 52), "bulletin", "GDLG_MED_OCC", "Méditerranée Large", directions.Gauche, "E", "")
                 CallBack = New CallBackEcran(AddressOf TheEcran.bulletins)
 
             Case "bulletin"
@@ -718,9 +718,9 @@ Partial Public Class Form1
                             colonne = CInt((colonne - 1) * 480 / 2) + 5
                             ligne = (ligne - 1) * 145 + 35
                             If PleineLargeur Then
-                                Z.AddZone(New Rectangle(5, ligne, 470, 140), "ville", favori.Attributes("code").Value, "5", 1, "E", "")
+                                Z.AddZone(New Rectangle(5, ligne, 470, 140), "ville", favori.Attributes("code").Value, "5", directions.Gauche, "E", "")
                             Else
-                                Z.AddZone(New Rectangle(colonne, ligne, 230, 140), "ville", favori.Attributes("code").Value, "5", 1, "E", "")
+                                Z.AddZone(New Rectangle(colonne, ligne, 230, 140), "ville", favori.Attributes("code").Value, "5", directions.Gauche, "E", "")
                             End If
                             ' The query grows as "codeville=A&codeville=B&". The server is only
                             ' called when at least one slot has a code.
@@ -734,12 +734,12 @@ Partial Public Class Form1
                 CallBack = New CallBackEcran(AddressOf TheEcran.Accueil)
 
             Case "airfrance"
-                Z.AddZone(New Rectangle(103, 49, 151, 94), "airregion", "1", "", 3, "E", "")
-                Z.AddZone(New Rectangle(20, 151, 125, 125), "airregion", "2", "", 3, "E", "")
-                Z.AddZone(New Rectangle(88, 287, 73, 141), "airregion", "3", "", 3, "E", "")
-                Z.AddZone(New Rectangle(251, 380, 67, 67), "airregion", "4", "", 3, "E", "")
-                Z.AddZone(New Rectangle(324, 351, 93, 65), "airregion", "5", "", 3, "E", "")
-                Z.AddZone(New Rectangle(424, 405, 43, 87), "airregion", "6", "", 3, "E", "")
+                Z.AddZone(New Rectangle(103, 49, 151, 94), "airregion", "1", "", directions.Haut, "E", "")
+                Z.AddZone(New Rectangle(20, 151, 125, 125), "airregion", "2", "", directions.Haut, "E", "")
+                Z.AddZone(New Rectangle(88, 287, 73, 141), "airregion", "3", "", directions.Haut, "E", "")
+                Z.AddZone(New Rectangle(251, 380, 67, 67), "airregion", "4", "", directions.Haut, "E", "")
+                Z.AddZone(New Rectangle(324, 351, 93, 65), "airregion", "5", "", directions.Haut, "E", "")
+                Z.AddZone(New Rectangle(424, 405, 43, 87), "airregion", "6", "", directions.Haut, "E", "")
                 GoSlide.Droite = "accueil"
                 GoSlide.Gauche = "airregion"
                 GoSlide.ParamGauche = "1"

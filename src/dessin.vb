@@ -137,16 +137,14 @@ Module dessin
     ''' and 255 is opaque. AlphaFormat 0 means any per-pixel alpha in the source is not used.
     ''' </summary>
     Public Sub DrawAlpha(ByVal gx As Graphics, ByVal image As Bitmap, ByVal transp As Byte, ByVal x As Integer, ByVal y As Integer)
-        Dim bytBlendOp As Byte = &H0 : Dim bytBlendFlags As Byte = &H0
-        Dim bytAlphaFormat As Byte = &H0
         Using g As Graphics = Graphics.FromImage(image)
             Dim hdc As IntPtr = gx.GetHdc()
             Dim hdc2 As IntPtr = g.GetHdc()
             Dim bf As BlendFunction = New BlendFunction()
-            bf.BlendOp = bytBlendOp
-            bf.BlendFlags = bytBlendFlags
+            bf.BlendOp = BlendOperation.AC_SRC_OVER
+            bf.BlendFlags = BlendFlags.Zero
             bf.SourceConstantAlpha = transp
-            bf.AlphaFormat = bytAlphaFormat
+            bf.AlphaFormat = 0
             PlatformAPIs.AlphaBlend(hdc, x, y, image.Width, image.Height, hdc2, 0, 0, image.Width, image.Height, bf)
             ' Both device contexts must be released before g is disposed and before gx is used
             ' again with GDI+.
@@ -181,7 +179,7 @@ Module dessin
         Dim r As Rectangle = New Rectangle(30, 289 - img.Height, img.Width, img.Height)
         Cible.DrawRectangle(New Pen(Color.Red, 2), r)
         DrawTxt(Cible, 30, 289 - img.Height, "NON", Color.Red, 10, FontStyle.Bold, StringAlignment.Center, img.Width, 50)
-        Z.AddZone(r, EcranNo, P1No, p2No, 0, "E", "")
+        Z.AddZone(r, EcranNo, P1No, p2No, directions.None, "E", "")
         ' The 205x50 bitmap from the red button is reused for the green one.
         gx.Dispose()
         gx = Graphics.FromImage(img)
@@ -192,7 +190,7 @@ Module dessin
         r = New Rectangle(30 + img.Width + 10, 289 - img.Height, img.Width, img.Height)
         Cible.DrawRectangle(New Pen(Color.Green, 2), r)
         DrawTxt(Cible, 30 + img.Width + 10, 289 - img.Height, "OUI", Color.Green, 10, FontStyle.Bold, StringAlignment.Center, img.Width, 50)
-        Z.AddZone(r, EcranYes, p1Yes, p2Yes, 0, "E", "")
+        Z.AddZone(r, EcranYes, p1Yes, p2Yes, directions.None, "E", "")
         img.Dispose()
         gx.Dispose()
     End Sub

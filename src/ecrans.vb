@@ -610,10 +610,10 @@ Public Class ecrans
       rectsrc = New Rectangle(0, 0, pays.Width / 6 * 4, pays.Height)
       rect = New Rectangle(0, 200, pays.Width / 6 * 4, pays.Height)
       G.DrawImage(pays, rect, rectsrc, GraphicsUnit.Pixel)
-      Z.AddZone(New Rectangle(0, 200, 120, 120), "langage", "1", "choisir", 0, "E", "")
-      Z.AddZone(New Rectangle(120, 200, 120, 120), "langage", "2", "choisir", 0, "E", "")
-      Z.AddZone(New Rectangle(240, 200, 120, 120), "langage", "3", "choisir", 0, "E", "")
-      Z.AddZone(New Rectangle(360, 200, 120, 120), "langage", "4", "choisir", 0, "E", "")
+      Z.AddZone(New Rectangle(0, 200, 120, 120), "langage", "1", "choisir", directions.None, "E", "")
+      Z.AddZone(New Rectangle(120, 200, 120, 120), "langage", "2", "choisir", directions.None, "E", "")
+      Z.AddZone(New Rectangle(240, 200, 120, 120), "langage", "3", "choisir", directions.None, "E", "")
+      Z.AddZone(New Rectangle(360, 200, 120, 120), "langage", "4", "choisir", directions.None, "E", "")
     Else
 
       ' After a choice, the chosen flag is centred with confirm to its right and cancel to its
@@ -627,11 +627,11 @@ Public Class ecrans
         rectsrc = New Rectangle(CType(4 * pays.Width / 6, Integer), 0, pays.Width / 6, pays.Height)
         rect = New Rectangle(CType((480 - pays.Width / 6) / 2 + pays.Width / 6, Integer), 200, pays.Width / 6, pays.Height)
         G.DrawImage(pays, rect, rectsrc, GraphicsUnit.Pixel)
-        Z.AddZone(rect, "langage", Lparam1, "confirmer", 0, "E", "") 'vert par courir
+        Z.AddZone(rect, "langage", Lparam1, "confirmer", directions.None, "E", "") 'vert par courir
         rectsrc = New Rectangle(CType(5 * pays.Width / 6, Integer), 0, pays.Width / 6, pays.Height)
         rect = New Rectangle(CType((480 - pays.Width / 6) / 2 - pays.Width / 6, Integer), 200, pays.Width / 6, pays.Height)
         G.DrawImage(pays, rect, rectsrc, GraphicsUnit.Pixel)
-        Z.AddZone(rect, "langage", "", "", 0, "E", "")
+        Z.AddZone(rect, "langage", "", "", directions.None, "E", "")
 
       End If
       If Lparam2 = "confirmer" Then
@@ -727,13 +727,13 @@ Public Class ecrans
       End Try
       If reqcode <> "" Then
 
-        Z.AddZone(New Rectangle(px, py, 240, 150), "accueilperso", noeud.Attributes("numero").Value, "confirmer", 0, "E", "")
+        Z.AddZone(New Rectangle(px, py, 240, 150), "accueilperso", noeud.Attributes("numero").Value, "confirmer", directions.None, "E", "")
         DrawTxt(G, px, py - 5, noeud.Attributes("ville").Value, Color.White, 7,,, 240, 150)
         DrawTxt(G, px, py + 35, pocketwindV4.langage.BTXT(5), Color.Red, 7, FontStyle.Bold,, 240, 120)
 
       Else
         ' Empty slots pass i + 1, matching the 1-based numero of filled slots.
-        Z.AddZone(New Rectangle(px, py, 240, 150), "accueilperso", i + 1, "ajouter", 0, "E", "")
+        Z.AddZone(New Rectangle(px, py, 240, 150), "accueilperso", i + 1, "ajouter", directions.None, "E", "")
         DrawTxt(G, px, py - 10, pocketwindV4.langage.BTXT(7), Color.Green, 10, FontStyle.Bold,, 240, 150)
         DrawTxt(G, px, py + 35, pocketwindV4.langage.BTXT(6), Color.LightGreen, 7, FontStyle.Bold,, 240, 120)
 

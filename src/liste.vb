@@ -352,13 +352,13 @@ Public Class liste
         If LevelCourant = LevelTotal Then
 
             If ChampRetour2 = "" Then
-                Z.AddZone(R, "ecran", N.Attributes(ChampRetour).Value, N.Attributes(ChampAffiche(LevelCourant)).Value, 3, "E", "")
+                Z.AddZone(R, "ecran", N.Attributes(ChampRetour).Value, N.Attributes(ChampAffiche(LevelCourant)).Value, directions.Haut, "E", "")
             Else
-                Z.AddZone(R, "ecran", N.Attributes(ChampRetour).Value, N.Attributes(ChampAffiche(LevelCourant)).Value, 3, "E", N.Attributes(ChampRetour2).Value)
+                Z.AddZone(R, "ecran", N.Attributes(ChampRetour).Value, N.Attributes(ChampAffiche(LevelCourant)).Value, directions.Haut, "E", N.Attributes(ChampRetour2).Value)
             End If
         Else
             '*** Zone clickable
-            Z.AddZone(R, "ecran", N.Attributes(0).Value, N.Attributes(ChampAffiche(LevelCourant)).Value, 3, "E", "")
+            Z.AddZone(R, "ecran", N.Attributes(0).Value, N.Attributes(ChampAffiche(LevelCourant)).Value, directions.Haut, "E", "")
         End If
 
 

@@ -117,7 +117,7 @@ Partial Public Class menus
         Dim Zone As ZoneClickable
         For Each Zone In ZonesClick
             If Zone.Menu = NumMenu Then
-                Z.AddZone(Zone.zone, Zone.ecran, Zone.Param, "", 3, Zone.Mode, "")
+                Z.AddZone(Zone.zone, Zone.ecran, Zone.Param, "", directions.Haut, Zone.Mode, "")
             End If
         Next
 

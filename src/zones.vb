@@ -32,7 +32,7 @@ Public Class zones
         End Get
     End Property
 
-    Public Sub AddZone(ByVal R As Rectangle, ByVal EcranCible As String, ByVal Param1 As String, ByVal Param2 As String, Optional ByVal SensSlide As Integer = 3, Optional ByVal ModeTravail As String = "E", Optional ByVal Param3 As String = "")
+    Public Sub AddZone(ByVal R As Rectangle, ByVal EcranCible As String, ByVal Param1 As String, ByVal Param2 As String, Optional ByVal SensSlide As Integer = directions.Haut, Optional ByVal ModeTravail As String = "E", Optional ByVal Param3 As String = "")
         ' AddZone scales the rectangle by ScreenScale; AddRect stores R unscaled.
         R.Height *= ScreenScale
         R.Width *= ScreenScale
@@ -76,7 +76,7 @@ Public Class zones
             .Numero = Me.ZonesClick.Count + 1
             .zone = R
             .ecran = EcranCible
-            .SlideSens = 3
+            .SlideSens = directions.Haut
             .Param1 = Param
             .Param2 = ""
             .Param3 = ""
