@@ -38,7 +38,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' The incoming screen during a slide, sized to the 480x800 design space.
     ''' </summary>
-    Private BMPnew As New Bitmap(480, 800)
+    Private BMPnew As New Bitmap(OriginalWidth, OriginalHeight)
     Private HasToBeGenerated As Boolean
     Private EcranActif As String
     Private Lparam1 As String
@@ -139,7 +139,7 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub ReDraw(Optional ByVal info As String = "")
         If info <> "" Then debugme("Redraw " & info)
-        Dim BMPtemp As New Bitmap(480, 800)
+        Dim BMPtemp As New Bitmap(OriginalWidth, OriginalHeight)
         Dim g As Graphics = Graphics.FromImage(BMPtemp)
         g.Clear(CouleurFond)
         Select Case Mode
@@ -148,13 +148,13 @@ Partial Public Class Form1
                 If IsSliding Then
                     Select Case DirSlide
                         Case directions.Droite
-                            g.DrawImage(BMPnew, Xanim - 480, 0)
+                            g.DrawImage(BMPnew, Xanim - OriginalWidth, 0)
                         Case directions.Gauche
-                            g.DrawImage(BMPnew, Xanim + 480, 0)
+                            g.DrawImage(BMPnew, Xanim + OriginalWidth, 0)
                         Case directions.Bas
-                            g.DrawImage(BMPnew, 0, Yanim - 800)
+                            g.DrawImage(BMPnew, 0, Yanim - OriginalHeight)
                         Case directions.Haut
-                            g.DrawImage(BMPnew, 0, Yanim + 800)
+                            g.DrawImage(BMPnew, 0, Yanim + OriginalHeight)
                     End Select
                 End If
 
@@ -166,7 +166,7 @@ Partial Public Class Form1
                     ' toolbar and 30 px (800 - 165 = 635 with a 70 px toolbar).
                     Dim srcListe As New Rectangle(0, 0 + TheListe.Ho - TheListe.Y, TheListe.BMP.Width, ScreenHeight - (65 + TB.Height + 30))
                     Dim destListe As New Rectangle(10, TheListe.Ho, TheListe.BMP.Width, ScreenHeight - (65 + TB.Height + 30))
-                    dessin.DrawTitre(g, 0, 0, 480, TheListe.TitreCourant)
+                    dessin.DrawTitre(g, 0, 0, OriginalWidth, TheListe.TitreCourant)
                     g.DrawImage(TheListe.BMP, destListe, srcListe, GraphicsUnit.Pixel)
                     debugme("drawliste ScreenHeight=" & ScreenHeight.ToString)
                 End If
@@ -207,7 +207,7 @@ Partial Public Class Form1
                         g.DrawRectangle(crayon, CInt(20 * Echelle), CInt(100 * Echelle), CInt(440 * Echelle), 20)
                     End Using
                 ElseIf LeTexte IsNot Nothing AndAlso LeTexte.BMP IsNot Nothing Then
-                    dessin.DrawTitre(g, 0, 0, 480, LeTexte.titre)
+                    dessin.DrawTitre(g, 0, 0, OriginalWidth, LeTexte.titre)
                     ' Text scrolls the same way under a 40 px title band. Row 40 - Y of the text
                     ' bitmap lands at screen row 40.
                     Dim srcTexte As New Rectangle(0, 40 - LeTexte.Y, LeTexte.Width, ScreenHeight - 65 - TB.Height - 30)
@@ -220,7 +220,7 @@ Partial Public Class Form1
                 If clavier.BMP IsNot Nothing Then
                     g.DrawImage(clavier.BMP, 0, 0)
                     Using pinceau As New SolidBrush(CouleurFond)
-                        g.FillRectangle(pinceau, 0, clavier.getYmot + 6, 480, 57)
+                        g.FillRectangle(pinceau, 0, clavier.getYmot + 6, OriginalWidth, 57)
                     End Using
                     ' Only the last 10 characters of a long word are shown. For example, a
                     ' 12-character word starts at character 3.
@@ -232,7 +232,7 @@ Partial Public Class Form1
                 End If
 
             Case Modes.GPS
-                dessin.DrawTitre(g, 0, 0, 480, "Geolocalisation")
+                dessin.DrawTitre(g, 0, 0, OriginalWidth, "Geolocalisation")
                 g.DrawImage(TheGPS.BMP, 20, 100)
 
         End Select
@@ -715,7 +715,7 @@ Partial Public Class Form1
                             ' and are 470 wide.
                             Dim ligne As Integer = CInt(Int((numero - 1) / 2) + 1)
                             Dim colonne As Integer = numero - (ligne - 1) * 2
-                            colonne = CInt((colonne - 1) * 480 / 2) + 5
+                            colonne = CInt((colonne - 1) * OriginalWidth / 2) + 5
                             ligne = (ligne - 1) * 145 + 35
                             If PleineLargeur Then
                                 Z.AddZone(New Rectangle(5, ligne, 470, 140), "ville", favori.Attributes("code").Value, "5", directions.Gauche, "E", "")
@@ -961,7 +961,7 @@ Partial Public Class Form1
             DirSlide = directions.Haut
             ScreenPredraw(BMPnew, "accueil")
             XanimDest = 0
-            YanimDest = -800
+            YanimDest = -OriginalHeight
             fTimer.Interval = 10
             IsSliding = True
         ElseIf fTimer.Interval = 3010 Then
@@ -1072,10 +1072,10 @@ Partial Public Class Form1
                             Select Case DirSlide
                                 Case directions.Bas
                                     XanimDest = 0
-                                    YanimDest = 800
+                                    YanimDest = OriginalHeight
                                 Case directions.Haut
                                     XanimDest = 0
-                                    YanimDest = -800
+                                    YanimDest = -OriginalHeight
                             End Select
                         Else
                             YanimDest = 0
@@ -1102,15 +1102,15 @@ Partial Public Class Form1
                                 Exit Sub
                             Case directions.Bas
                                 XanimDest = 0
-                                YanimDest = 800
+                                YanimDest = OriginalHeight
                             Case directions.Haut
                                 XanimDest = 0
-                                YanimDest = -800
+                                YanimDest = -OriginalHeight
                             Case directions.Gauche
-                                XanimDest = -480
+                                XanimDest = -OriginalWidth
                                 YanimDest = 0
                             Case directions.Droite
-                                XanimDest = 480
+                                XanimDest = OriginalWidth
                                 YanimDest = 0
                         End Select
                         ' The zone's own working mode decides how the target is pre-drawn (cached
@@ -1296,7 +1296,7 @@ Partial Public Class Form1
             lockmouse(True)
             debugme("download demandé")
             Using gTitre As Graphics = Me.CreateGraphics
-                dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(58))
+                dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, langage.TXT(58))
             End Using
             Dim box As BoxOuiNon
             ' The user is asked before connecting only when automatic connection is off.
@@ -1361,14 +1361,14 @@ Partial Public Class Form1
         lockmouse(True)
         debugme("downloader Attempt downloading " & downloader.CurrentFile.Path)
         Using gTitre As Graphics = Me.CreateGraphics
-            dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(4))
+            dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, langage.TXT(4))
         End Using
     End Sub
 
     Private Sub downloader_FileDownloadSucceeded() Handles downloader.FileDownloadSucceeded
         If Not downloader.fini Then
             Using gTitre As Graphics = Me.CreateGraphics
-                dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(5))
+                dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, langage.TXT(5))
             End Using
             debugme("downloader " & downloader.CurrentFile.Name & " : SUCCES")
         End If
@@ -1382,7 +1382,7 @@ Partial Public Class Form1
         debugme("downloader FAILED")
         HasToBeGenerated = False
         Using gTitre As Graphics = Me.CreateGraphics
-            dessin.DrawTitreHilight(gTitre, 0, 0, 480, "FAILED")
+            dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, "FAILED")
         End Using
     End Sub
 
@@ -1390,7 +1390,7 @@ Partial Public Class Form1
         debugme("downloader COMPLETED")
         HasToBeGenerated = True
         Using gTitre As Graphics = Me.CreateGraphics
-            dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(6))
+            dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, langage.TXT(6))
         End Using
         ' In zoom mode the downloaded picture is loaded for panning and the toolbar shows zoom
         ' out, back and zoom in. Other modes draw their screen through the callback.
@@ -1419,7 +1419,7 @@ Partial Public Class Form1
                 Me.ReDraw("dwwnl " & downloader.CurrentFilePercentage(0).ToString)
             Else
                 Using gTitre As Graphics = Me.CreateGraphics
-                    dessin.DrawTitreHilight(gTitre, 0, 0, 480, langage.TXT(2))
+                    dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, langage.TXT(2))
                 End Using
             End If
         End If
@@ -1470,7 +1470,7 @@ Partial Public Class Form1
         DirSlide = directions.Haut
         IsSliding = True
         XanimDest = 0
-        YanimDest = -800
+        YanimDest = -OriginalHeight
         fTimer.Enabled = True
         ReDraw()
     End Sub
@@ -1491,7 +1491,7 @@ Partial Public Class Form1
         DirSlide = directions.Haut
         IsSliding = True
         XanimDest = 0
-        YanimDest = -800
+        YanimDest = -OriginalHeight
         fTimer.Enabled = True
     End Sub
 
@@ -1564,7 +1564,7 @@ Partial Public Class Form1
                         ScreenPredraw(BMPnew, EcranActif, Lparam1, Lparam2, Lparam3, ModeTravail)
                         IsSliding = True
                         XanimDest = 0
-                        YanimDest = -800
+                        YanimDest = -OriginalHeight
                         fTimer.Enabled = True
                 End Select
 
@@ -1588,7 +1588,7 @@ Partial Public Class Form1
                         ScreenPredraw(BMPnew, EcranActif, Lparam1, Lparam2, Lparam3, ModeTravail)
                         IsSliding = True
                         XanimDest = 0
-                        YanimDest = -800
+                        YanimDest = -OriginalHeight
                         fTimer.Enabled = True
                 End Select
 
@@ -1677,13 +1677,13 @@ Partial Public Class Form1
         ScreenPredraw(BMPnew, EcranActif, param1, param2, param3, ModeTravail)
         IsSliding = True
         XanimDest = 0
-        YanimDest = -800
+        YanimDest = -OriginalHeight
         fTimer.Enabled = True
     End Sub
 
     Private Sub Wait(ByVal txt As String)
         Using gTitre As Graphics = Me.CreateGraphics
-            dessin.DrawTitreHilight(gTitre, 0, 0, 480, txt)
+            dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, txt)
         End Using
     End Sub
 

@@ -140,7 +140,7 @@ Public Class Xgps
             dessin.DrawTxt(G, 300, 47, "Longitude", Color.Gray, 5, , StringAlignment.Far, 135)
             dessin.DrawTxt(G, 300, 64, Longitude, Color.White, 7, , StringAlignment.Far, 135)
 
-            dessin.DrawTxt(G, 0, TBMP.Height + 10, _Ville, Color.Orange, 14, FontStyle.Bold, StringAlignment.Center, 480, , , True)
+            dessin.DrawTxt(G, 0, TBMP.Height + 10, _Ville, Color.Orange, 14, FontStyle.Bold, StringAlignment.Center, OriginalWidth, , , True)
 
 
         End If

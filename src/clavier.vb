@@ -123,7 +123,7 @@ Partial Public Class clavier
 
     Public Sub New(ByVal Titre As String, ByVal leTexte As String)
         Dim Lig As Integer, col As Integer, GG As Graphics, i As Integer
-        Me._BMP = New Bitmap(480, 800)
+        Me._BMP = New Bitmap(OriginalWidth, OriginalHeight)
         Me._Titre = Titre
         Me._Texte = leTexte
 
@@ -143,7 +143,7 @@ Partial Public Class clavier
         GG = Graphics.FromImage(Me._BMP)
         GG.Clear(CouleurFond)
 
-        Call DrawTitre(GG, 0, 0, 480, Titre)
+        Call DrawTitre(GG, 0, 0, OriginalWidth, Titre)
         Call DrawTxt(GG, 20, 35, Me._Texte, Color.DarkGray, 8, FontStyle.Regular, StringAlignment.Center, 440, 0, False, False, False)
 
         ' i numbers the 40 cells row by row. Cells 1 to 36 are ordinary keys, 37 draws the wide

@@ -12,7 +12,7 @@ Module dessin
             If Taille = 4 Then Taille = 7 Else Taille = 14
         End If
         Dim Police As Font = New Font("Tahoma", Taille, Style)
-        If Largeur = 0 Then Largeur = 480 - X
+        If Largeur = 0 Then Largeur = OriginalWidth - X
         Dim HauteurTexte As Integer = Hauteur
         If Hauteur = 0 Then
             HauteurTexte = 1600 - Y
@@ -71,7 +71,7 @@ Module dessin
         skinimg.Dispose()
         skinimg = Nothing
     End Sub
-    Public Sub DrawTitreHilight(ByVal Cible As Graphics, Optional ByVal X As Integer = 0, Optional ByVal Y As Integer = 0, Optional ByVal Largeur As Integer = 480, Optional ByVal Texte As String = "")
+    Public Sub DrawTitreHilight(ByVal Cible As Graphics, Optional ByVal X As Integer = 0, Optional ByVal Y As Integer = 0, Optional ByVal Largeur As Integer = OriginalWidth, Optional ByVal Texte As String = "")
         ' Only the width is scaled. The tiles stay 35 px, so a smaller Echelle gives fewer tiles
         ' rather than smaller ones.
         Largeur = Largeur * Echelle
@@ -158,7 +158,7 @@ Module dessin
     ''' to its own screen and parameters.
     ''' </summary>
     Public Sub DrawMsgBox(ByVal Cible As Graphics, ByVal EcranYes As String, ByVal p1Yes As String, ByVal p2Yes As String, ByVal EcranNo As String, ByVal P1No As String, ByVal p2No As String, ByVal Question As String)
-        Dim img As New Bitmap(480, 800)
+        Dim img As New Bitmap(OriginalWidth, OriginalHeight)
         Dim gx As Graphics = Graphics.FromImage(img)
         gx.Clear(Color.Black)
         DrawAlpha(Cible, img, 99, 0, 0)

@@ -20,31 +20,31 @@ Public Class ecrans
     Dim G As Graphics
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
-    DrawTitre(G, 0, 0, 480, titre)
+    DrawTitre(G, 0, 0, OriginalWidth, titre)
     G.Dispose()
   End Sub
   Public Sub DrawListe(Optional ByVal titre As String = "Liste de choix")
     Dim G As Graphics
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
-    DrawTitre(G, 0, 0, 480, titre)
+    DrawTitre(G, 0, 0, OriginalWidth, titre)
     ' The list box height works out to ScreenHeight - TB.Height - 45. For a 640 px screen with a
     ' 50 px TB, that is 545.
-    pocketwindV4.dessin.DrawBox("liste", G, 0, 35, 480, ScreenHeight - 65 - Form1.TB.Height - 30 + 50)
+    pocketwindV4.dessin.DrawBox("liste", G, 0, 35, OriginalWidth, ScreenHeight - 65 - Form1.TB.Height - 30 + 50)
     G.Dispose()
   End Sub
   Public Sub DrawZoom(Optional ByVal titre As String = "Loading...")
     Dim G As Graphics
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
-    DrawTitre(G, 0, 0, 480, titre)
+    DrawTitre(G, 0, 0, OriginalWidth, titre)
     G.Dispose()
   End Sub
   Public Sub DrawTexte(Optional ByVal titre As String = "Loading...")
     Dim G As Graphics
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
-    DrawTitre(G, 0, 0, 480, titre)
+    DrawTitre(G, 0, 0, OriginalWidth, titre)
     G.Dispose()
   End Sub
   ''' <summary>
@@ -69,7 +69,7 @@ Public Class ecrans
     Dim SecteurVent As String
     Dim G As Graphics = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
-    DrawTitre(G, 0, 0, 480, pocketwindV4.langage.JourSemaine(Now) + " " + DatePart(DateInterval.Day, Now).ToString + " " + pocketwindV4.langage.MoisAnnee(Now))
+    DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.JourSemaine(Now) + " " + DatePart(DateInterval.Day, Now).ToString + " " + pocketwindV4.langage.MoisAnnee(Now))
     Dim XMLf1 As New XmlDocument
 
     'difficile d'inserer un cdata, on va donc passer par une astuce
@@ -568,13 +568,13 @@ Public Class ecrans
     Dim imfr As Bitmap = Skin.getskin("france")
     Dim imw As Integer = imfr.Width
     Dim imh As Integer = imfr.Height
-    Dim imx As Integer = (480 - imw) / 2
+    Dim imx As Integer = (OriginalWidth - imw) / 2
     Dim imy As Integer = 60
     Dim r2 As New Rectangle(imx, imy, imw, imh)
 
     G.DrawImage(imfr, r2, 0, 0, imw, imh, GraphicsUnit.Pixel, pocketwindV4.attr)
 
-    DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(22))
+    DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(22))
     Z.DrawZones(G, Color.White)
     G.Dispose()
     imfr.Dispose()
@@ -621,15 +621,15 @@ Public Class ecrans
       ' parameters, which brings back the first view.
       If Lparam2 = "choisir" Then
         rectsrc = New Rectangle(CType((CInt(Lparam1) - 1) * pays.Width / 6, Integer), 0, pays.Width / 6, pays.Height)
-        rect = New Rectangle(CType((480 - pays.Width / 6) / 2, Integer), 200, pays.Width / 6, pays.Height)
+        rect = New Rectangle(CType((OriginalWidth - pays.Width / 6) / 2, Integer), 200, pays.Width / 6, pays.Height)
         G.DrawImage(pays, rect, rectsrc, GraphicsUnit.Pixel)
 
         rectsrc = New Rectangle(CType(4 * pays.Width / 6, Integer), 0, pays.Width / 6, pays.Height)
-        rect = New Rectangle(CType((480 - pays.Width / 6) / 2 + pays.Width / 6, Integer), 200, pays.Width / 6, pays.Height)
+        rect = New Rectangle(CType((OriginalWidth - pays.Width / 6) / 2 + pays.Width / 6, Integer), 200, pays.Width / 6, pays.Height)
         G.DrawImage(pays, rect, rectsrc, GraphicsUnit.Pixel)
         Z.AddZone(rect, "langage", Lparam1, "confirmer", directions.None, "E", "") 'vert par courir
         rectsrc = New Rectangle(CType(5 * pays.Width / 6, Integer), 0, pays.Width / 6, pays.Height)
-        rect = New Rectangle(CType((480 - pays.Width / 6) / 2 - pays.Width / 6, Integer), 200, pays.Width / 6, pays.Height)
+        rect = New Rectangle(CType((OriginalWidth - pays.Width / 6) / 2 - pays.Width / 6, Integer), 200, pays.Width / 6, pays.Height)
         G.DrawImage(pays, rect, rectsrc, GraphicsUnit.Pixel)
         Z.AddZone(rect, "langage", "", "", directions.None, "E", "")
 
@@ -661,7 +661,7 @@ Public Class ecrans
     Dim G As Graphics
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
-    DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(47))
+    DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(47))
 
     Xmlf2 = New XmlDocument
 
@@ -759,7 +759,7 @@ Public Class ecrans
 
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
-    DrawTitre(G, 0, 0, 480, "Photo satellite" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString)
+    DrawTitre(G, 0, 0, OriginalWidth, "Photo satellite" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString)
     G.Dispose()
   End Sub
   Public Sub webcams()
@@ -767,7 +767,7 @@ Public Class ecrans
 
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
-    DrawTitre(G, 0, 0, 480, "WEBCAMS" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString)
+    DrawTitre(G, 0, 0, OriginalWidth, "WEBCAMS" & System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString)
     G.Dispose()
 
   End Sub
@@ -812,7 +812,7 @@ Public Class ecrans
 
     prevision = VGetXMLvalue(xml, "/root/now/C")
     ' txt(25) is used for 5 and txt(24) for 12 and 24. An "s" is appended in every case.
-    DrawTitre(G, 0, 0, 480, prevision & " - " & pocketwindV4.langage.txt(23) & " " & duree.ToString & " " & CType(IIf(duree = 5, pocketwindV4.langage.txt(25), pocketwindV4.langage.txt(24)), String) & "s")
+    DrawTitre(G, 0, 0, OriginalWidth, prevision & " - " & pocketwindV4.langage.txt(23) & " " & duree.ToString & " " & CType(IIf(duree = 5, pocketwindV4.langage.txt(25), pocketwindV4.langage.txt(24)), String) & "s")
 
     prevision = VGetXMLvalue(xml, "/root/now/I")
     If IsNumeric(prevision) Then
@@ -993,7 +993,7 @@ Public Class ecrans
         'tableau sur 24 heures
         LigneY = 170
         DrawBox("box", G, 3, LigneY, 474, 330)
-        DrawTxt(G, 0, LigneY + 70, "Courbe du vent sur 24 heures et chance de précipitation (rouge)", Color.Gray, 5,,, 480)
+        DrawTxt(G, 0, LigneY + 70, "Courbe du vent sur 24 heures et chance de précipitation (rouge)", Color.Gray, 5,,, OriginalWidth)
 
         Dim largeurtexte As Integer = 19
         For j As Integer = 1 To 24
@@ -1067,7 +1067,7 @@ Public Class ecrans
         'tableau sur 12 heures
         LigneY = 170
         DrawBox("box", G, 3, LigneY, 474, 330)
-        DrawTxt(G, 0, LigneY + 80, "Courbe du vent sur 12 heures et chance de précipitation (rouge)", Color.Gray, 5,,, 480)
+        DrawTxt(G, 0, LigneY + 80, "Courbe du vent sur 12 heures et chance de précipitation (rouge)", Color.Gray, 5,,, OriginalWidth)
 
         ' This is the 24-hour chart with 38 px columns. Temperature carries its unit, and the wind
         ' label sits one column width above the arrow.
@@ -1161,14 +1161,14 @@ Public Class ecrans
     vent = Skin.getskin("vent")
     Dim imw As Integer = imfr.Width
     Dim imh As Integer = imfr.Height
-    Dim imx As Integer = (480 - imw) / 2
+    Dim imx As Integer = (OriginalWidth - imw) / 2
     Dim imy As Integer = 60
     Dim r2 As New Rectangle(imx, imy, imw, imh)
 
     G.DrawImage(imfr, r2, 0, 0, imw, imh, GraphicsUnit.Pixel, pocketwindV4.attr)
     imfr.Dispose()
     imfr = Nothing
-    DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(21))
+    DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(21))
 
     xml = New xmlfile
     If xml.load("\xml\airfrance.xml") Then
@@ -1263,7 +1263,7 @@ Public Class ecrans
         ' 4 is centred at x = 80, y = 190.
         If noeudregion.Attributes("numero").Value = Lparam1 Then
 
-          DrawTitre(G, 0, 0, 480, GetAttribut(noeudregion, "nom"))
+          DrawTitre(G, 0, 0, OriginalWidth, GetAttribut(noeudregion, "nom"))
           For Each noeud As XmlNode In noeudregion.ChildNodes
             Dim textheure As String = noeud.Attributes("numero").Value
             noposition = noposition + 1
@@ -1348,22 +1348,22 @@ Public Class ecrans
     Dim NomDeFichier As String = cheminCourant & "\xml\meteofrance.xml"
     Dim imw As Integer = v.Width
     Dim imh As Integer = v.Height
-    Dim imx As Integer = (480 - imw) / 2
+    Dim imx As Integer = (OriginalWidth - imw) / 2
     Dim imy As Integer = 60
     Dim r2 As New Rectangle(imx, imy, imw, imh)
 
     G.DrawImage(v, r2, 0, 0, imw, imh, GraphicsUnit.Pixel, pocketwindV4.attr)
     Select Case Lparam1
       Case "0"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(33))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(33))
       Case "1"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(34))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(34))
       Case "2"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(35))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(35))
       Case "3"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(36) & pocketwindV4.langage.JourSemaine(3))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(36) & pocketwindV4.langage.JourSemaine(3))
       Case "4"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(36) & pocketwindV4.langage.JourSemaine(4))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(36) & pocketwindV4.langage.JourSemaine(4))
     End Select
 
     If System.IO.File.Exists(NomDeFichier) Then
@@ -1449,22 +1449,22 @@ Public Class ecrans
 
     Dim imw As Integer = v.Width
     Dim imh As Integer = v.Height
-    Dim imx As Integer = (480 - imw) / 2
+    Dim imx As Integer = (OriginalWidth - imw) / 2
     Dim imy As Integer = 60
     Dim r2 As New Rectangle(imx, imy, imw, imh)
 
     G.DrawImage(v, r2, 0, 0, imw, imh, GraphicsUnit.Pixel, pocketwindV4.attr)
     Select Case Lparam1
       Case "0"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(33))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(33))
       Case "1"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(34))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(34))
       Case "2"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(35))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(35))
       Case "3"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(36) & pocketwindV4.langage.JourSemaine(3))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(36) & pocketwindV4.langage.JourSemaine(3))
       Case "4"
-        DrawTitre(G, 0, 0, 480, pocketwindV4.langage.TXT(36) & pocketwindV4.langage.JourSemaine(4))
+        DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(36) & pocketwindV4.langage.JourSemaine(4))
     End Select
     If System.IO.File.Exists(NomDeFichier) Then
       Dim XMLf1 As New XmlDocument
@@ -1527,7 +1527,7 @@ Public Class ecrans
     Dim xml As New xmlfile
     If xml.load("\xml\port" & Lparam1 & ".xml") Then
       Dim XMLf1 As XmlDocument = xml.getxml
-      DrawTitre(G, 0, 0, 480, GetAttribut(XMLf1.DocumentElement, "port"))
+      DrawTitre(G, 0, 0, OriginalWidth, GetAttribut(XMLf1.DocumentElement, "port"))
       Dim Y As Integer = 40
       Dim jour As String = ""
       For Each noeud As XmlNode In XMLf1.DocumentElement.GetElementsByTagName("maree")
@@ -1562,9 +1562,9 @@ Public Class ecrans
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
     If Existe = True Then
-      DrawTitre(G, 0, 0, 480, "Creation de l'écran en cours...")
+      DrawTitre(G, 0, 0, OriginalWidth, "Creation de l'écran en cours...")
     Else
-      DrawTitre(G, 0, 0, 480, "Pas d'écran disponible")
+      DrawTitre(G, 0, 0, OriginalWidth, "Pas d'écran disponible")
       DrawTxt(G, 0, 50, "Création annulée", Color.Red, 7, FontStyle.Bold, StringAlignment.Center, ScreenWidth)
       DrawTxt(G, 0, 80, "l'écran demandé n'est pas disponible.", Color.White, 6,,, ScreenWidth)
       DrawTxt(G, 0, 100, "le programmeur a encore du travail !", Color.White, 6,,, ScreenWidth)
@@ -1603,7 +1603,7 @@ Public Class ecrans
     G = Graphics.FromImage(LeBitmapCible)
     G.Clear(CouleurFond)
 
-    DrawTitre(G, 0, 0, 480, TitreEcran)
+    DrawTitre(G, 0, 0, OriginalWidth, TitreEcran)
     Dim i, j As Integer
     Dim lisvichamp As String
     Dim NomDeFichier As String = cheminCourant & "\xml\airfrance.xml"
@@ -1688,11 +1688,11 @@ Public Class ecrans
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
 
-    DrawTitre(G, 0, 0, 480, "A propos de pocketwind " & Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString)
+    DrawTitre(G, 0, 0, OriginalWidth, "A propos de pocketwind " & Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString)
     Dim pocketwindlogo As Bitmap = Skin.getskin("about")
 
-    DrawBox("white", G, 0, 40, 480, 300)
-    G.DrawImage(pocketwindlogo, CInt((480 - pocketwindlogo.Width) / 2), 50)
+    DrawBox("white", G, 0, 40, OriginalWidth, 300)
+    G.DrawImage(pocketwindlogo, CInt((OriginalWidth - pocketwindlogo.Width) / 2), 50)
     DrawTxt(G, 20, 60 + pocketwindlogo.Height + 0, "PocketWind est un logiciel permettant d'obtenir la météo", Color.Black, 6,,, ScreenWidth - 40)
     DrawTxt(G, 20, 60 + pocketwindlogo.Height + 20, "dans le monde entier grâce aux informations en provenance", Color.Black, 6,,, ScreenWidth - 40)
     DrawTxt(G, 20, 60 + pocketwindlogo.Height + 40, "des sites weatherchannel, NNOA et météo France et des", Color.Black, 6,,, ScreenWidth - 40)
@@ -1841,7 +1841,7 @@ Public Class ecrans
   Private Sub Wait(ByVal txt As String)
     ' This draws straight onto the form, not into BMP.
     Using gTitre As Graphics = Form1.CreateGraphics
-      dessin.DrawTitreHilight(gTitre, 0, 0, 480, txt)
+      dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, txt)
     End Using
   End Sub
   ''' <summary>

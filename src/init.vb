@@ -306,7 +306,7 @@ Public Class init
     Public Sub InitInfo(ByVal txt As String)
         debugme("init : " & txt)
         Using gTitre As Graphics = Form1.CreateGraphics
-            dessin.DrawTitreHilight(gTitre, 0, 0, 480, txt)
+            dessin.DrawTitreHilight(gTitre, 0, 0, OriginalWidth, txt)
         End Using
     End Sub
 

@@ -219,7 +219,7 @@ Public Class liste
         '*** la liste est vide
         BMPliste = New Bitmap(440, 100)
         Dim G As Graphics = Graphics.FromImage(BMPliste)
-        DrawTxt(G, 0, 50, ETXT(4), Color.LightPink, 10, FontStyle.Bold, StringAlignment.Center, 480, 0, False, False, False)
+        DrawTxt(G, 0, 50, ETXT(4), Color.LightPink, 10, FontStyle.Bold, StringAlignment.Center, OriginalWidth, 0, False, False, False)
         G.Dispose()
 
     End Sub

@@ -66,10 +66,10 @@ Partial Public Class menus
         For N As Integer = 0 To NBmenus - 1
             BMP(N).titre = GetXMLvalue(xmldoc, N, 0, "", "titre/" & langue)
             If N > 0 Then
-                BMP(N).BMP = New Bitmap(480, 800)
+                BMP(N).BMP = New Bitmap(OriginalWidth, OriginalHeight)
                 Dim G As Graphics = Graphics.FromImage(BMP(N).BMP)
                 G.Clear(CouleurFond)
-                DrawTitre(G, 0, 0, 480, BMP(N).titre)
+                DrawTitre(G, 0, 0, OriginalWidth, BMP(N).titre)
                 Dim L As Integer = 1
                 While GetXMLvalue(xmldoc, N, L, "", "ecran") <> ""
                     Dim Zone As New ZoneClickable

@@ -125,7 +125,7 @@ Module moduleglobal
     ''' </summary>
     Public ScreenWidth As Integer = Screen.PrimaryScreen.WorkingArea.Width
     Public ScreenHeight As Integer = Screen.PrimaryScreen.WorkingArea.Height
-    Public ScreenScale As Single = Screen.PrimaryScreen.WorkingArea.Width / 480
+    Public ScreenScale As Single = Screen.PrimaryScreen.WorkingArea.Width / OriginalWidth
     Public LangageCourant As Integer = 0
     Public cheminCourant As String = Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath)
     ''' <summary>
@@ -133,12 +133,12 @@ Module moduleglobal
     ''' </summary>
     Public attr As New Drawing.Imaging.ImageAttributes
     Public Const OriginalWidth As Integer = 480
-    Public Const Originalheight As Integer = 800
+    Public Const OriginalHeight As Integer = 800
     ''' <summary>
     ''' A 480 px wide screen gives 1 and a 240 px one gives 0.5; DrawTxt and DrawTitreHilight branch
     ''' on this.
     ''' </summary>
-    Public Echelle As Single = Screen.PrimaryScreen.WorkingArea.Width / 480
+    Public Echelle As Single = Screen.PrimaryScreen.WorkingArea.Width / OriginalWidth
     Public Z As New zones
     Public Skin As New skin.main
     Public UserEmail As String = ""
