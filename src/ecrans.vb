@@ -52,20 +52,20 @@ Public Class ecrans
   ''' draws one box per favourite slot, two per row, or help text when no slot is set.
   ''' </summary>
   Public Sub Accueil()
-    Dim Ico100skin As Bitmap = Skin.getskin("thermometre")
+    Dim Thermometre As Bitmap = Skin.getskin("thermometre")
     Dim vent As Bitmap
     Dim Image100 As Bitmap
     Image100 = Skin.getskin("ico100")
     vent = Skin.getskin("vent")
     Dim Xcentre, Ycentre, Noposition As Integer
-    Dim marime As Integer
-    Dim vitent, pression As String
+    Dim LigneIcone As Integer
+    Dim VitesseVent, pression As String
     Dim rect As Rectangle
     Dim arrayjours() As String
-    Dim viewfiveday As Boolean
+    Dim PleineLargeur As Boolean
     Dim xml As New xmlfile
-    Dim tableau(8) As Boolean
-    Dim Afficher5jours As Boolean = True
+    Dim Occupe(8) As Boolean
+    Dim AucunFavori As Boolean = True
     Dim SecteurVent As String
     Dim G As Graphics = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
@@ -321,18 +321,18 @@ Public Class ecrans
       Dim nodeListfavori As XmlNodeList
       nodeListfavori = XMLf1.DocumentElement.GetElementsByTagName("favori")
 
-      Dim ville As String
+      Dim valeur As String
 
       Dim noeud As XmlNode
       ' Every slot is marked in tableau before any box is drawn, because each box checks whether
       ' its row neighbour is occupied. Any non-empty code also turns off the help text.
       For Each noeud In nodeListfavori
         Noposition = CType(noeud.Attributes("numero").Value, Integer)
-        tableau(Noposition) = Not (noeud.Attributes("code").Value = "")
-        If Not noeud.Attributes("code").Value = "" Then Afficher5jours = False
+        Occupe(Noposition) = Not (noeud.Attributes("code").Value = "")
+        If Not noeud.Attributes("code").Value = "" Then AucunFavori = False
       Next
       'Apres la gestion des sauts de ligne car C. impossible d'envoyer accueilperso de manière brute
-      If Not Afficher5jours Then
+      If Not AucunFavori Then
         'gestion des sauts de ligne
         For Each noeud In nodeListfavori
           Noposition = CType(noeud.Attributes("numero").Value, Integer)
@@ -341,9 +341,9 @@ Public Class ecrans
             If xml.load("\xml\" & noeud.Attributes("code").Value & ".xml") Then
               ' 1ere position de ligne avec le deplacement
               If Noposition / 2 = Int(Noposition / 2) Then
-                viewfiveday = Not tableau(Noposition - 1)
+                PleineLargeur = Not Occupe(Noposition - 1)
               Else
-                viewfiveday = Not tableau(Noposition + 1)
+                PleineLargeur = Not Occupe(Noposition + 1)
 
               End If
 
@@ -355,7 +355,7 @@ Public Class ecrans
               Xcentre = Noposition - (Ycentre - 1) * 2
               Xcentre = (Xcentre - 1) * 240 + 5
               Ycentre = (Ycentre - 1) * 145 + 35
-              If viewfiveday Then
+              If PleineLargeur Then
                 DrawBox("box", G, 5, Ycentre, 470, 140)
                 Xcentre = 5
               Else
@@ -366,37 +366,37 @@ Public Class ecrans
 
 
               'ville
-              ville = VGetXMLvalue(Xmld, "/root/now/C")
+              valeur = VGetXMLvalue(Xmld, "/root/now/C")
 
 
-              DrawTxt(G, Xcentre + 15, Ycentre - 1, ville, Color.White, 5, FontStyle.Bold, StringAlignment.Near, 240, 30,, False, False)
+              DrawTxt(G, Xcentre + 15, Ycentre - 1, valeur, Color.White, 5, FontStyle.Bold, StringAlignment.Near, 240, 30,, False, False)
 
 
               'icone
-              ville = VGetXMLvalue(Xmld, "/root/now/I")
-              If ville <> "" And IsNumeric(ville) Then
+              valeur = VGetXMLvalue(Xmld, "/root/now/I")
+              If valeur <> "" And IsNumeric(valeur) Then
 
                 ' Icon codes count from 1 across a sheet of 10 columns of 100 px cells. Code 23
                 ' gives row 3, column 3, so the source cell starts at (200, 200). Code 10 stays in
                 ' row 1, column 10.
-                marime = Int((CType(ville, Double) - 1) / 10) + 1
-                Noposition = CInt(ville - (marime - 1) * 10)
+                LigneIcone = Int((CType(valeur, Double) - 1) / 10) + 1
+                Noposition = CInt(valeur - (LigneIcone - 1) * 10)
                 ' The icon is centred on Xcentre + 120 in both layouts, since the wide layout
                 ' resets Xcentre to 5.
                 rect = New Rectangle(Xcentre + 120 - 50, Ycentre + 30, 100, 100)
-                G.DrawImage(Image100, rect, (Noposition - 1) * 100, (marime - 1) * 100, 100, 100, GraphicsUnit.Pixel, attr)
+                G.DrawImage(Image100, rect, (Noposition - 1) * 100, (LigneIcone - 1) * 100, 100, 100, GraphicsUnit.Pixel, attr)
 
               End If
 
               'Thermometre & temp
               'graduations du thermo
-              ville = VGetXMLvalue(Xmld, "/root/now/T")
+              valeur = VGetXMLvalue(Xmld, "/root/now/T")
               Dim T As Integer
               If VGetXMLvalue(Xmld, "/root/now/F") <> "" Then
                 T = VGetXMLvalue(Xmld, "/root/now/F")
               Else
-                If IsNumeric(ville) Then
-                  T = ville
+                If IsNumeric(valeur) Then
+                  T = valeur
                 Else
                   T = 0
                 End If
@@ -427,15 +427,15 @@ Public Class ecrans
                    Noposition = 6
 
               End Select
-              G.DrawImage(Ico100skin, Xcentre + 10, Ycentre + 33, New Rectangle(Noposition * 16, 0, 16, Ico100skin.Height), GraphicsUnit.Pixel)
+              G.DrawImage(Thermometre, Xcentre + 10, Ycentre + 33, New Rectangle(Noposition * 16, 0, 16, Thermometre.Height), GraphicsUnit.Pixel)
 
               'température
-              If ville <> VGetXMLvalue(Xmld, "/root/now/F") Then
-                If CouleurTemp(ville) <> Nothing Then DrawTxt(G, Xcentre + 25, Ycentre + 88, GetTemperature(CInt(ville), True), CouleurTemp(ville), 7, FontStyle.Regular, StringAlignment.Near, 120)
-                ville = VGetXMLvalue(Xmld, "/root/now/F")
-                If CouleurTemp(ville) <> Nothing Then DrawTxt(G, Xcentre + 25, Ycentre + 28, GetTemperature(CInt(ville), True), CouleurTemp(ville), 9, FontStyle.Regular, StringAlignment.Near, 120)
+              If valeur <> VGetXMLvalue(Xmld, "/root/now/F") Then
+                If CouleurTemp(valeur) <> Nothing Then DrawTxt(G, Xcentre + 25, Ycentre + 88, GetTemperature(CInt(valeur), True), CouleurTemp(valeur), 7, FontStyle.Regular, StringAlignment.Near, 120)
+                valeur = VGetXMLvalue(Xmld, "/root/now/F")
+                If CouleurTemp(valeur) <> Nothing Then DrawTxt(G, Xcentre + 25, Ycentre + 28, GetTemperature(CInt(valeur), True), CouleurTemp(valeur), 9, FontStyle.Regular, StringAlignment.Near, 120)
               Else
-                If CouleurTemp(ville) <> Nothing Then DrawTxt(G, Xcentre + 25, Ycentre + 28, GetTemperature(CInt(ville), True), CouleurTemp(ville), 9, FontStyle.Regular, StringAlignment.Near, 120)
+                If CouleurTemp(valeur) <> Nothing Then DrawTxt(G, Xcentre + 25, Ycentre + 28, GetTemperature(CInt(valeur), True), CouleurTemp(valeur), 9, FontStyle.Regular, StringAlignment.Near, 120)
               End If
 
               'pression
@@ -450,28 +450,28 @@ Public Class ecrans
                   pression = "↓"
               End Select
               'Attention, il y a eu une modif ici...
-              ville = VGetXMLvalue(Xmld, "/root/now/P")
+              valeur = VGetXMLvalue(Xmld, "/root/now/P")
               ' Pressure is left-aligned here, and the time H is drawn right-aligned on the same
               ' row further down.
-              DrawTxt(G, Xcentre + 10, Ycentre + 120, ville & " Hpa" & pression, Color.DarkGray, 6, FontStyle.Regular, StringAlignment.Near, 120)
+              DrawTxt(G, Xcentre + 10, Ycentre + 120, valeur & " Hpa" & pression, Color.DarkGray, 6, FontStyle.Regular, StringAlignment.Near, 120)
 
               'vent
               'si valeur = 0 ==>
               '         afficher CALM
               'valeur<>0, afficher icone+valeur+
-              vitent = VGetXMLvalue(Xmld, "/root/now/V")
-              If CouleurVent(vitent) <> Nothing Then
+              VitesseVent = VGetXMLvalue(Xmld, "/root/now/V")
+              If CouleurVent(VitesseVent) <> Nothing Then
                 ' A speed of exactly "0" shows txt(27) in place of the speed, gust and arrow.
-                If vitent = "0" Then
+                If VitesseVent = "0" Then
                   DrawTxt(G, Xcentre + 105, Ycentre + 28, pocketwindV4.langage.txt(27), Color.DarkGray, 8, FontStyle.Bold, StringAlignment.Far, 120)
                 Else
-                  DrawTxt(G, Xcentre + 105, Ycentre + 28, GetVent(CInt(vitent), True), CouleurVent(vitent), 10, FontStyle.Bold, StringAlignment.Far, 120, 0, False, True)
+                  DrawTxt(G, Xcentre + 105, Ycentre + 28, GetVent(CInt(VitesseVent), True), CouleurVent(VitesseVent), 10, FontStyle.Bold, StringAlignment.Far, 120, 0, False, True)
                   'icone vent
-                  ville = VGetXMLvalue(Xmld, "/root/now/R")
-                  If ville <> "" And ville <> "0" Then DrawTxt(G, Xcentre + 105, Ycentre + 55, GetVent(CInt(ville), True), Color.Red, 8, FontStyle.Bold, StringAlignment.Far, 120, 0, False, True)
+                  valeur = VGetXMLvalue(Xmld, "/root/now/R")
+                  If valeur <> "" And valeur <> "0" Then DrawTxt(G, Xcentre + 105, Ycentre + 55, GetVent(CInt(valeur), True), Color.Red, 8, FontStyle.Bold, StringAlignment.Far, 120, 0, False, True)
                   SecteurVent = VGetXMLvalue(Xmld, "/root/now/S")
                   If SecteurVent <> "" Then
-                    rect = GetRectangleVent(SecteurVent, vitent)
+                    rect = GetRectangleVent(SecteurVent, VitesseVent)
                     Dim rect2 As New Rectangle(Xcentre + 120 - 30, Ycentre + 90 - 30, 60, 60)
                     G.DrawImage(vent, rect2, rect.Left, rect.Top, rect.Width, rect.Height, GraphicsUnit.Pixel, attr)
                   End If
@@ -479,10 +479,10 @@ Public Class ecrans
                 End If
               End If
 
-              ville = VGetXMLvalue(Xmld, "/root/now/H")
-              DrawTxt(G, Xcentre + 10, Ycentre + 120, ville, Color.DarkGray, 6, FontStyle.Regular, StringAlignment.Far, 210)
+              valeur = VGetXMLvalue(Xmld, "/root/now/H")
+              DrawTxt(G, Xcentre + 10, Ycentre + 120, valeur, Color.DarkGray, 6, FontStyle.Regular, StringAlignment.Far, 210)
               'heures du jour si sur la meme ligne
-              If viewfiveday Then
+              If PleineLargeur Then
                 Dim largeurtexte As Integer = 44
                 Dim TXTy As Integer = Ycentre + 25
 
@@ -491,41 +491,41 @@ Public Class ecrans
                   ' to 294.
                   Dim tx As Integer = CInt(250 + ((j - 1) + 0.5) * largeurtexte)
                   If VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/H") <> "" Then
-                    ville = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/H")
-                    DrawTxt(G, CInt(tx - largeurtexte / 2), TXTy, ville & "h", Color.White, 5,,, largeurtexte)
+                    valeur = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/H")
+                    DrawTxt(G, CInt(tx - largeurtexte / 2), TXTy, valeur & "h", Color.White, 5,,, largeurtexte)
 
-                    ville = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/I")
+                    valeur = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/I")
 
-                    marime = Int((CType(ville, Double) - 1) / 10) + 1
-                    Noposition = CInt(ville - (marime - 1) * 10)
+                    LigneIcone = Int((CType(valeur, Double) - 1) / 10) + 1
+                    Noposition = CInt(valeur - (LigneIcone - 1) * 10)
                     rect = New Rectangle(CInt(tx - largeurtexte / 2), TXTy + 15, largeurtexte, largeurtexte)
-                    G.DrawImage(Image100, rect, (Noposition - 1) * 100, (marime - 1) * 100, 100, 100, GraphicsUnit.Pixel, attr)
+                    G.DrawImage(Image100, rect, (Noposition - 1) * 100, (LigneIcone - 1) * 100, 100, 100, GraphicsUnit.Pixel, attr)
 
-                    ville = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/T")
+                    valeur = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/T")
 
-                    If CouleurTemp(ville) <> Nothing Then DrawTxt(G, CInt(tx - largeurtexte / 2), TXTy + largeurtexte + 15, GetTemperature(CInt(ville), True), CouleurTemp(ville), 5,,, largeurtexte)
-                    SecteurVent = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/V")
-                    ville = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/S")
+                    If CouleurTemp(valeur) <> Nothing Then DrawTxt(G, CInt(tx - largeurtexte / 2), TXTy + largeurtexte + 15, GetTemperature(CInt(valeur), True), CouleurTemp(valeur), 5,,, largeurtexte)
+                    VitesseVent = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/V")
+                    SecteurVent = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/S")
 
-                    Dim rectsrc As Rectangle = GetRectangleVent(ville, SecteurVent)
+                    Dim rectsrc As Rectangle = GetRectangleVent(SecteurVent, VitesseVent)
                     rect = New Rectangle(CInt(tx - largeurtexte / 2 + 5), CInt(TXTy + 15 + 5), largeurtexte - 10, largeurtexte - 10)
                     G.DrawImage(vent, rect, rectsrc.Left, rectsrc.Top, rectsrc.Width, rectsrc.Height, GraphicsUnit.Pixel, attr)
 
-                    If CouleurVent(SecteurVent) <> Nothing Then
-                      DrawTxt(G, CInt(tx - largeurtexte / 2), TXTy + largeurtexte + 35, GetVent(CInt(SecteurVent), True), CouleurVent(SecteurVent), 4,,, largeurtexte)
+                    If CouleurVent(VitesseVent) <> Nothing Then
+                      DrawTxt(G, CInt(tx - largeurtexte / 2), TXTy + largeurtexte + 35, GetVent(CInt(VitesseVent), True), CouleurVent(VitesseVent), 4,,, largeurtexte)
                     End If
 
-                    ville = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/R")
-                    If ville <> "0" And CouleurVent(ville) <> Nothing Then
-                      DrawTxt(G, CInt(tx - largeurtexte / 2), TXTy + largeurtexte + 50, GetVent(CInt(ville), True), CouleurVent(ville), 4,,, largeurtexte)
+                    valeur = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/R")
+                    If valeur <> "0" And CouleurVent(valeur) <> Nothing Then
+                      DrawTxt(G, CInt(tx - largeurtexte / 2), TXTy + largeurtexte + 50, GetVent(CInt(valeur), True), CouleurVent(valeur), 4,,, largeurtexte)
                     End If
 
-                    ville = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/P")
+                    valeur = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/P")
                     G.FillRectangle(New SolidBrush(Color.DarkRed), CInt(tx - largeurtexte / 2 + 2), TXTy + largeurtexte + 65, largeurtexte - 4, 4)
 
                     ' P is a percentage of the 40 px track, so 50 fills 20 px of red over the dark
                     ' red background.
-                    G.FillRectangle(New SolidBrush(Color.Red), CInt(tx - largeurtexte / 2 + 2), TXTy + largeurtexte + 65, CInt((CType(ville, Double) / 100) * (largeurtexte - 4)), 4)
+                    G.FillRectangle(New SolidBrush(Color.Red), CInt(tx - largeurtexte / 2 + 2), TXTy + largeurtexte + 65, CInt((CType(valeur, Double) / 100) * (largeurtexte - 4)), 4)
 
                   End If
 
@@ -555,7 +555,7 @@ Public Class ecrans
     G.Dispose()
 
     ' The skin bitmaps are released only after G, once nothing more is drawn with them.
-    Ico100skin.Dispose()
+    Thermometre.Dispose()
     Image100.Dispose()
     vent.Dispose()
     SaveMe()
@@ -656,14 +656,11 @@ Public Class ecrans
   ''' </summary>
   Public Sub AccueilPerso()
     debugme("accueilperso " & Lparam1 & "/" & Lparam2)
-    Dim xml1 As New XmlDocument
     Dim Xmlf2 As New XmlDocument
     Dim G As Graphics
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
     DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(47))
-
-    Xmlf2 = New XmlDocument
 
     Try
       Xmlf2.Load(cheminCourant & "\config\favoris.xml")
@@ -742,10 +739,10 @@ Public Class ecrans
     Next
     G.Dispose()
     If Lparam2 = "confirmer" Then
-      Dim o As New BoxOuiNon(pocketwindV4.langage.BTXT(9), "ouinon")
+      Dim box As New BoxOuiNon(pocketwindV4.langage.BTXT(9), "ouinon")
       ' On YES the whole screen is drawn again with "supprimer", and the first loop then removes
       ' the slot. This pass's zones go first, so the new ones are the only ones left.
-      If o.reponse = "YES" Then
+      If box.reponse = "YES" Then
         Lparam2 = "supprimer"
         Z.Clear()
         AccueilPerso()
@@ -780,12 +777,12 @@ Public Class ecrans
     ' other numbers give just the header block.
     Dim duree As Integer = CInt(Lparam2)
     Dim prevision As String
-    Dim marime As Integer
-    Dim tiv As String
+    Dim LigneIcone As Integer
+    Dim SecteurVent, pression As String
     Dim Eyecandy As Bitmap = Nothing
     Dim Image100 As Bitmap
     Image100 = Skin.getskin("ico100")
-    Dim tivimg As Bitmap = Skin.getskin("vent")
+    Dim SkinVent As Bitmap = Skin.getskin("vent")
     Dim G As Graphics
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
@@ -802,7 +799,7 @@ Public Class ecrans
       MsgBox("Le format des données XML est incorrect. Je ne peux pas dessiner l'écran.", MsgBoxStyle.Critical, "Problème XML")
       G.Dispose()
       Image100.Dispose()
-      tivimg.Dispose()
+      SkinVent.Dispose()
       Exit Sub
     End Try
 
@@ -817,11 +814,11 @@ Public Class ecrans
     prevision = VGetXMLvalue(xml, "/root/now/I")
     If IsNumeric(prevision) Then
 
-      marime = Int((CType(prevision, Double) - 1) / 10) + 1
-      i = CInt(prevision - (marime - 1) * 10)
+      LigneIcone = Int((CType(prevision, Double) - 1) / 10) + 1
+      i = CInt(prevision - (LigneIcone - 1) * 10)
 
       rect = New Rectangle(14, 45, 100, 100)
-      G.DrawImage(Image100, rect, (i - 1) * 100, (marime - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
+      G.DrawImage(Image100, rect, (i - 1) * 100, (LigneIcone - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
 
     End If
     Eyecandy = Skin.getskin("boussole")
@@ -830,8 +827,8 @@ Public Class ecrans
     G.DrawImage(Eyecandy, rect, 0, 0, Eyecandy.Width, Eyecandy.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
     Dim boussole_x As Integer = Eyecandy.Width
     Dim boussole_y As Integer = Eyecandy.Height
-    tiv = VGetXMLvalue(xml, "/root/now/S")
-    Dim viv As String = VGetXMLvalue(xml, "/root/now/V")
+    SecteurVent = VGetXMLvalue(xml, "/root/now/S")
+    Dim VitesseVent As String = VGetXMLvalue(xml, "/root/now/V")
 
     heure = VGetXMLvalue(xml, "/root/now/H")
     ' Everything from here down, charts included, is drawn only when the observation time H parses
@@ -839,20 +836,20 @@ Public Class ecrans
     If IsDate(heure) Then
       debugme("Heure =" & CType(heure, Date).Hour)
 
-      If CouleurVent(viv) <> Nothing Then
-        If tiv <> "" And viv <> "" Then
-          If viv = "0" Then
+      If CouleurVent(VitesseVent) <> Nothing Then
+        If SecteurVent <> "" And VitesseVent <> "" Then
+          If VitesseVent = "0" Then
 
             DrawTxt(G, 340, 41, pocketwindV4.langage.txt(27), Color.DarkGray, 10, FontStyle.Bold, StringAlignment.Near)
 
           Else
 
-            DrawTxt(G, 340, 41, GetVent(CInt(viv), True), CouleurVent(viv), 13, FontStyle.Bold, StringAlignment.Near, 0, 0, False, True)
+            DrawTxt(G, 340, 41, GetVent(CInt(VitesseVent), True), CouleurVent(VitesseVent), 13, FontStyle.Bold, StringAlignment.Near, 0, 0, False, True)
             rect = New Rectangle(CType(245 + boussole_x / 2 - 30, Integer), CType(44 + boussole_y / 2 - 30, Integer), 60, 60)
-            Dim rect2 As Rectangle = GetRectangleVent(tiv, viv)
-            G.DrawImage(tivimg, rect, rect2.Left, rect2.Top, rect2.Width, rect2.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
-            tiv = VGetXMLvalue(xml, "/root/now/R")
-            If tiv <> "" And tiv <> "0" Then DrawTxt(G, 342, 82, GetVent(CInt(tiv), True), Color.Red, 11, FontStyle.Bold, StringAlignment.Near, 0, 0, False, True)
+            Dim rect2 As Rectangle = GetRectangleVent(SecteurVent, VitesseVent)
+            G.DrawImage(SkinVent, rect, rect2.Left, rect2.Top, rect2.Width, rect2.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
+            prevision = VGetXMLvalue(xml, "/root/now/R")
+            If prevision <> "" And prevision <> "0" Then DrawTxt(G, 342, 82, GetVent(CInt(prevision), True), Color.Red, 11, FontStyle.Bold, StringAlignment.Near, 0, 0, False, True)
           End If
 
         End If
@@ -868,19 +865,19 @@ Public Class ecrans
       If CouleurTemp(prevision) <> Nothing Then DrawTxt(G, 123, 41, GetTemperature(CInt(prevision), True), CouleurTemp(prevision), 14, FontStyle.Bold, StringAlignment.Near)
 
       prevision = VGetXMLvalue(xml, "/root/now/P")
-      tiv = ""
+      pression = ""
 
-      tiv = VGetXMLvalue(xml, "/root/now/E")
+      pression = VGetXMLvalue(xml, "/root/now/E")
 
-      Select Case tiv
+      Select Case pression
         Case "steady"
-          tiv = "→"
+          pression = "→"
         Case "rising"
-          tiv = "↑"
+          pression = "↑"
         Case "falling"
-          tiv = "↓"
+          pression = "↓"
       End Select
-      DrawTxt(G, 125, 83, prevision & " Hpa" & tiv, Color.LightGray, 7, FontStyle.Regular, StringAlignment.Near)
+      DrawTxt(G, 125, 83, prevision & " Hpa" & pression, Color.LightGray, 7, FontStyle.Regular, StringAlignment.Near)
       prevision = VGetXMLvalue(xml, "/root/now/U")
       DrawTxt(G, 125, 107, "Hum " & prevision & "%", Color.LightGray, 7, FontStyle.Regular, StringAlignment.Near)
 
@@ -896,17 +893,17 @@ Public Class ecrans
       prevision = VGetXMLvalue(xml, "/root/now/IM")
 
       If IsNumeric(prevision) Then
-        marime = Int((CType(prevision, Double) - 1) / 10) + 1
-        i = CInt(prevision - (marime - 1) * 10)
+        LigneIcone = Int((CType(prevision, Double) - 1) / 10) + 1
+        i = CInt(prevision - (LigneIcone - 1) * 10)
         ' Code 0 would give row 0 and a negative source Y, because Int(-0.1) is -1. It is sent to
         ' row 3, column 10 of the 30 px moon sheet instead.
         If prevision = "0" Then
-          marime = 3
+          LigneIcone = 3
           i = 10
         End If
 
         rect = New Rectangle(10, 130, 30, 30)
-        G.DrawImage(Eyecandy, rect, (i - 1) * 30, (marime - 1) * 30, 30, 30, GraphicsUnit.Pixel, pocketwindV4.attr)
+        G.DrawImage(Eyecandy, rect, (i - 1) * 30, (LigneIcone - 1) * 30, 30, 30, GraphicsUnit.Pixel, pocketwindV4.attr)
 
       End If
       '' If xml 5 jours On va dessiner le tableau en haut des prévision à la Miroir/tour Eiffel
@@ -932,21 +929,21 @@ Public Class ecrans
           If Not (j = 0 And CType(heure, Date).Hour > 14) Then
             prevision = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/jour/I")
 
-            marime = Int((CType(prevision, Double) - 1) / 10) + 1
-            i = CInt(prevision - (marime - 1) * 10)
+            LigneIcone = Int((CType(prevision, Double) - 1) / 10) + 1
+            i = CInt(prevision - (LigneIcone - 1) * 10)
 
             rect = New Rectangle(LigneActuelle - 40, LigneY + 57, 80, 80)
-            G.DrawImage(Image100, rect, (i - 1) * 100, (marime - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
+            G.DrawImage(Image100, rect, (i - 1) * 100, (LigneIcone - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
 
             prevision = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/hi")
             If CouleurTemp(prevision) <> Nothing Then DrawTxt(G, LigneActuelle - 42, LigneY + 37, GetTemperature(CInt(prevision), True), CouleurTemp(prevision), 8, FontStyle.Regular, StringAlignment.Near, 96)
-            tiv = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/jour/V")
+            VitesseVent = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/jour/V")
             prevision = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/jour/S")
-            rectvent = GetRectangleVent(prevision, tiv)
+            rectvent = GetRectangleVent(prevision, VitesseVent)
 
             rect = New Rectangle(LigneActuelle - 25, LigneY + 60, 50, 50)
-            G.DrawImage(tivimg, rect, rectvent.Left, rectvent.Top, rectvent.Width, rectvent.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
-            If CouleurVent(tiv) <> Nothing Then DrawTxt(G, LigneActuelle - 48, LigneY + 132, GetVent(CInt(tiv), True), CouleurVent(tiv), 8, FontStyle.Bold, StringAlignment.Center, 96)
+            G.DrawImage(SkinVent, rect, rectvent.Left, rectvent.Top, rectvent.Width, rectvent.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
+            If CouleurVent(VitesseVent) <> Nothing Then DrawTxt(G, LigneActuelle - 48, LigneY + 132, GetVent(CInt(VitesseVent), True), CouleurVent(VitesseVent), 8, FontStyle.Bold, StringAlignment.Center, 96)
             G.FillRectangle(New SolidBrush(Color.MidnightBlue), LigneActuelle - 40, LigneY + 158, 80, 5)
 
             prevision = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/jour/U")
@@ -967,20 +964,20 @@ Public Class ecrans
 
           prevision = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/nuit/I")
 
-          marime = Int((CType(prevision, Double) - 1) / 10) + 1
-          i = CInt(prevision - (marime - 1) * 10)
+          LigneIcone = Int((CType(prevision, Double) - 1) / 10) + 1
+          i = CInt(prevision - (LigneIcone - 1) * 10)
 
           rect = New Rectangle(LigneActuelle - 35, LigneY + 63, 70, 70)
-          G.DrawImage(Image100, rect, (i - 1) * 100, (marime - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
+          G.DrawImage(Image100, rect, (i - 1) * 100, (LigneIcone - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
 
           prevision = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/low")
           If CouleurTemp(prevision) <> Nothing Then DrawTxt(G, LigneActuelle - 42, LigneY + 48, GetTemperature(CInt(prevision), True), CouleurTemp(prevision), 7, FontStyle.Regular, StringAlignment.Near, 96)
-          tiv = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/nuit/V")
+          VitesseVent = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/nuit/V")
           prevision = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/nuit/S")
-          rectvent = GetRectangleVent(prevision, tiv)
+          rectvent = GetRectangleVent(prevision, VitesseVent)
           rect = New Rectangle(LigneActuelle - 20, LigneY + 80, 40, 40)
-          G.DrawImage(tivimg, rect, rectvent.Left, rectvent.Top, rectvent.Width, rectvent.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
-          If CouleurVent(tiv) <> Nothing Then DrawTxt(G, LigneActuelle - 48, LigneY + 132, GetVent(CInt(tiv), True), CouleurVent(tiv), 7, FontStyle.Bold, StringAlignment.Center, 96)
+          G.DrawImage(SkinVent, rect, rectvent.Left, rectvent.Top, rectvent.Width, rectvent.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
+          If CouleurVent(VitesseVent) <> Nothing Then DrawTxt(G, LigneActuelle - 48, LigneY + 132, GetVent(CInt(VitesseVent), True), CouleurVent(VitesseVent), 7, FontStyle.Bold, StringAlignment.Center, 96)
           G.FillRectangle(New SolidBrush(Color.MidnightBlue), LigneActuelle - 40, LigneY + 158, 80, 5)
           prevision = VGetXMLvalue(xml, "/root/jours[@numero=" & j & "]/nuit/U")
           G.FillRectangle(New SolidBrush(Color.SteelBlue), LigneActuelle - 40, LigneY + 158, CInt((CType(prevision, Double) / 100) * 80), 5)
@@ -1024,19 +1021,19 @@ Public Class ecrans
               End Select
             End If
 
-            marime = Int((CType(prevision, Double) - 1) / 10) + 1
-            i = CInt(prevision - (marime - 1) * 10)
+            LigneIcone = Int((CType(prevision, Double) - 1) / 10) + 1
+            i = CInt(prevision - (LigneIcone - 1) * 10)
             rect = New Rectangle(LigneActuelle, LigneY + 25, largeurtexte, largeurtexte)
-            G.DrawImage(Image100, rect, (i - 1) * 100, (marime - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
+            G.DrawImage(Image100, rect, (i - 1) * 100, (LigneIcone - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
 
             prevision = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/T")
 
             If CouleurTemp(prevision) <> Nothing Then
               DrawTxt(G, LigneActuelle, LigneY + 45, GetTemperature(CInt(prevision), False), CouleurTemp(prevision), 4,,, largeurtexte)
             End If
-            viv = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/V")
+            VitesseVent = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/V")
             prevision = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/S")
-            rectvent = GetRectangleVent(prevision, viv)
+            rectvent = GetRectangleVent(prevision, VitesseVent)
 
             ' The chart is 200 px tall with its floor at LigneY + 300, scaled so that 40 fills it.
             ' Wind 20 draws a 100 px bar whose top is at LigneY + 200. Values above 40 rise past
@@ -1048,11 +1045,11 @@ Public Class ecrans
               ' above the wind stays visible.
               GradientFill.Fill(G, New Rectangle(LigneActuelle + 1, CInt(LigneY + 300 - (CType(prevision, Double) / 40) * 200), largeurtexte - 2, CInt(CType(prevision, Double) / 40 * 200)), Color.Red, Color.Black, GradientFill.FillDirection.TopToBottom)
             End If
-            rect = New Rectangle(LigneActuelle, CInt(LigneY + 300 - (CType(viv, Double) / 40) * 200 - 20), largeurtexte, largeurtexte)
-            G.DrawImage(tivimg, rect, rectvent.Left, rectvent.Top, rectvent.Width, rectvent.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
+            rect = New Rectangle(LigneActuelle, CInt(LigneY + 300 - (CType(VitesseVent, Double) / 40) * 200 - 20), largeurtexte, largeurtexte)
+            G.DrawImage(SkinVent, rect, rectvent.Left, rectvent.Top, rectvent.Width, rectvent.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
 
-            If CouleurVent(viv) <> Nothing Then DrawTxt(G, LigneActuelle, CInt(LigneY + 300 - (CType(viv, Double) / 40) * 200 - 40), GetVent(CInt(viv), False), CouleurVent(viv), 4,,, largeurtexte)
-            GradientFill.Fill(G, New Rectangle(LigneActuelle + 1, CInt(LigneY + 300 - (CType(viv, Double) / 40) * 200), largeurtexte - 2, CInt(CType(viv, Double) / 40 * 200)), CouleurVent(viv), Color.Black, GradientFill.FillDirection.TopToBottom)
+            If CouleurVent(VitesseVent) <> Nothing Then DrawTxt(G, LigneActuelle, CInt(LigneY + 300 - (CType(VitesseVent, Double) / 40) * 200 - 40), GetVent(CInt(VitesseVent), False), CouleurVent(VitesseVent), 4,,, largeurtexte)
+            GradientFill.Fill(G, New Rectangle(LigneActuelle + 1, CInt(LigneY + 300 - (CType(VitesseVent, Double) / 40) * 200), largeurtexte - 2, CInt(CType(VitesseVent, Double) / 40 * 200)), CouleurVent(VitesseVent), Color.Black, GradientFill.FillDirection.TopToBottom)
             prevision = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/P")
             ' The red line rises from the floor by P percent of 200 px, so 75 reaches 150 px.
             G.DrawLine(New Pen(Color.Red), LigneActuelle, CInt(LigneY + 100 + (200 - 200 * CType(prevision, Double) / 100)), LigneActuelle, LigneY + 100 + 200)
@@ -1097,30 +1094,30 @@ Public Class ecrans
               End Select
             End If
 
-            marime = Int((CType(prevision, Double) - 1) / 10) + 1
-            i = CInt(prevision - (marime - 1) * 10)
+            LigneIcone = Int((CType(prevision, Double) - 1) / 10) + 1
+            i = CInt(prevision - (LigneIcone - 1) * 10)
             rect = New Rectangle(LigneActuelle, LigneY + 25, largeurtexte, largeurtexte)
-            G.DrawImage(Image100, rect, (i - 1) * 100, (marime - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
+            G.DrawImage(Image100, rect, (i - 1) * 100, (LigneIcone - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
 
             prevision = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/T")
 
             If CouleurTemp(prevision) <> Nothing Then
               DrawTxt(G, LigneActuelle, LigneY + 25 + largeurtexte, GetTemperature(CInt(prevision), True), CouleurTemp(prevision), 5,,, largeurtexte)
             End If
-            viv = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/V")
+            VitesseVent = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/V")
             prevision = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/S")
-            rectvent = GetRectangleVent(prevision, viv)
+            rectvent = GetRectangleVent(prevision, VitesseVent)
 
             G.FillRectangle(New SolidBrush(couleurbarre), LigneActuelle + 1, LigneY + 300 - 200, largeurtexte - 2, 200)
             prevision = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/R")
             If prevision <> "" Then
               GradientFill.Fill(G, New Rectangle(LigneActuelle + 1, CInt(LigneY + 300 - (CType(prevision, Double) / 40) * 200), largeurtexte - 2, CInt(CType(prevision, Double) / 40 * 200)), Color.Red, Color.Black, GradientFill.FillDirection.TopToBottom)
             End If
-            rect = New Rectangle(LigneActuelle, CInt(LigneY + 300 - (CType(viv, Double) / 40) * 200 - largeurtexte), largeurtexte, largeurtexte)
-            G.DrawImage(tivimg, rect, rectvent.Left, rectvent.Top, rectvent.Width, rectvent.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
+            rect = New Rectangle(LigneActuelle, CInt(LigneY + 300 - (CType(VitesseVent, Double) / 40) * 200 - largeurtexte), largeurtexte, largeurtexte)
+            G.DrawImage(SkinVent, rect, rectvent.Left, rectvent.Top, rectvent.Width, rectvent.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
 
-            If CouleurVent(viv) <> Nothing Then DrawTxt(G, LigneActuelle, CInt(LigneY + 300 - (CType(viv, Double) / 40) * 200 - largeurtexte - 20), GetVent(CInt(viv), False), CouleurVent(viv), 6,,, largeurtexte)
-            GradientFill.Fill(G, New Rectangle(LigneActuelle + 1, CInt(LigneY + 300 - (CType(viv, Double) / 40) * 200), largeurtexte - 2, CInt(CType(viv, Double) / 40 * 200)), CouleurVent(viv), Color.Black, GradientFill.FillDirection.TopToBottom)
+            If CouleurVent(VitesseVent) <> Nothing Then DrawTxt(G, LigneActuelle, CInt(LigneY + 300 - (CType(VitesseVent, Double) / 40) * 200 - largeurtexte - 20), GetVent(CInt(VitesseVent), False), CouleurVent(VitesseVent), 6,,, largeurtexte)
+            GradientFill.Fill(G, New Rectangle(LigneActuelle + 1, CInt(LigneY + 300 - (CType(VitesseVent, Double) / 40) * 200), largeurtexte - 2, CInt(CType(VitesseVent, Double) / 40 * 200)), CouleurVent(VitesseVent), Color.Black, GradientFill.FillDirection.TopToBottom)
             prevision = VGetXMLvalue(xml, "/root/heure[@numero=" & j & "]/P")
             G.DrawLine(New Pen(Color.Red), LigneActuelle, CInt(LigneY + 100 + (200 - 200 * CType(prevision, Double) / 100)), LigneActuelle, LigneY + 100 + 200)
           Else
@@ -1134,8 +1131,8 @@ Public Class ecrans
 
     End If
     G.Dispose()
-    tivimg.Dispose()
-    tivimg = Nothing
+    SkinVent.Dispose()
+    SkinVent = Nothing
     Image100.Dispose()
     Image100 = Nothing
     If Eyecandy IsNot Nothing Then
@@ -1153,7 +1150,7 @@ Public Class ecrans
     Dim vent As Bitmap
 
     Dim prevision As String
-    Dim tiv As String
+    Dim VitesseVent As String
     Dim xml As xmlfile
     Dim reg As String
 
@@ -1205,12 +1202,12 @@ Public Class ecrans
 
             prevision = GetAttribut(noeud, "secteur")
 
-            tiv = GetAttribut(noeud, "vent")
+            VitesseVent = GetAttribut(noeud, "vent")
 
-            If Not prevision = "" And Not tiv = "" Then
+            If Not prevision = "" And Not VitesseVent = "" Then
               rect = New Rectangle(CInt(x - 17.5), CInt(y - 17.5), 35, 35)
 
-              Dim rect2 As Rectangle = GetRectangleVent(prevision, tiv)
+              Dim rect2 As Rectangle = GetRectangleVent(prevision, VitesseVent)
 
               G.DrawImage(vent, rect, rect2.Left, rect2.Top, rect2.Width, rect2.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
             End If
@@ -1244,10 +1241,10 @@ Public Class ecrans
     Dim xml As New xmlfile()
     Dim i As Integer
     If xml.load("\xml\airfrance.xml") Then
-      Dim Image100Back As Image
-      Dim Image100HD As Image
-      Image100Back = Skin.getskin("ico100")
-      Image100HD = Skin.getskin("vent")
+      Dim Image100 As Image
+      Dim vent As Image
+      Image100 = Skin.getskin("ico100")
+      vent = Skin.getskin("vent")
 
       Dim XMLf1 As New XmlDocument
       XMLf1 = xml.getxml
@@ -1255,9 +1252,9 @@ Public Class ecrans
       nodeListregion = XMLf1.DocumentElement.GetElementsByTagName("region")
 
       Dim prevision As String
-      Dim vitess As String
+      Dim VitesseVent As String
       Dim Xcentre, Ycentre As Integer
-      Dim marime As Integer
+      Dim LigneIcone As Integer
       For Each noeudregion As XmlNode In nodeListregion
         ' Only the region whose numero equals Lparam1 is drawn, as three 160 px boxes per row. Box
         ' 4 is centred at x = 80, y = 190.
@@ -1265,7 +1262,7 @@ Public Class ecrans
 
           DrawTitre(G, 0, 0, OriginalWidth, GetAttribut(noeudregion, "nom"))
           For Each noeud As XmlNode In noeudregion.ChildNodes
-            Dim textheure As String = noeud.Attributes("numero").Value
+            Dim numero As String = noeud.Attributes("numero").Value
             noposition = noposition + 1
             Ycentre = CType(Int((noposition - 1) / 3) + 1, Integer)
 
@@ -1275,27 +1272,27 @@ Public Class ecrans
             DrawBox("box", G, (Xcentre - 80) + 5, Ycentre, 150, 150)
             prevision = GetAttribut(noeud, "icone")
             If prevision <> "" Then
-              marime = Int((CType(prevision, Double) - 1) / 10) + 1
+              LigneIcone = Int((CType(prevision, Double) - 1) / 10) + 1
 
-              i = CInt(prevision - (marime - 1) * 10)
+              i = CInt(prevision - (LigneIcone - 1) * 10)
               Try
                 rect = New Rectangle(Xcentre - 50, Ycentre + 20, 100, 100)
-                G.DrawImage(Image100Back, rect, (i - 1) * 100, (marime - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
+                G.DrawImage(Image100, rect, (i - 1) * 100, (LigneIcone - 1) * 100, 100, 100, GraphicsUnit.Pixel, pocketwindV4.attr)
               Catch et As Exception
               End Try
 
             End If
 
 
-            vitess = GetAttribut(noeud, "vent")
+            VitesseVent = GetAttribut(noeud, "vent")
             prevision = GetAttribut(noeud, "secteur")
 
-            If Not prevision = "" And Not vitess = "" Then
+            If Not prevision = "" And Not VitesseVent = "" Then
               rect = New Rectangle(Xcentre - 30, Ycentre + 40, 60, 60)
 
-              Dim rect2 As Rectangle = GetRectangleVent(prevision, vitess)
+              Dim rect2 As Rectangle = GetRectangleVent(prevision, VitesseVent)
 
-              G.DrawImage(Image100HD, rect, rect2.Left, rect2.Top, rect2.Width, rect2.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
+              G.DrawImage(vent, rect, rect2.Left, rect2.Top, rect2.Width, rect2.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
             End If
             prevision = GetAttribut(noeud, "ville")
             DrawTxt(G, Xcentre - 80, Ycentre - 5, prevision, Color.White, 7,,, 160)
@@ -1307,8 +1304,8 @@ Public Class ecrans
               DrawTxt(G, Xcentre - 80 + 30, Ycentre + 105, GetTemperature(CInt(prevision), True), CouleurTemp(prevision), 6, FontStyle.Regular, StringAlignment.Near, 160)
             End If
 
-            If CouleurVent(vitess) <> Nothing Then
-              DrawTxt(G, Xcentre - 80 - 10, Ycentre + 105, vitess & " Nds", CouleurVent(vitess), 8, FontStyle.Bold, StringAlignment.Far, 160)
+            If CouleurVent(VitesseVent) <> Nothing Then
+              DrawTxt(G, Xcentre - 80 - 10, Ycentre + 105, VitesseVent & " Nds", CouleurVent(VitesseVent), 8, FontStyle.Bold, StringAlignment.Far, 160)
             End If
           Next
 
@@ -1316,8 +1313,8 @@ Public Class ecrans
 
       Next
       G.Dispose()
-      If Image100Back IsNot Nothing Then Image100Back.Dispose()
-      If Image100HD IsNot Nothing Then Image100HD.Dispose()
+      If Image100 IsNot Nothing Then Image100.Dispose()
+      If vent IsNot Nothing Then vent.Dispose()
 
       SaveMe()
     Else
@@ -1339,20 +1336,20 @@ Public Class ecrans
     G.Clear(CouleurFond)
     Dim prevision As String
     Dim noposition As Integer
-    Dim v As Bitmap = Skin.getskin("france")
+    Dim imfr As Bitmap = Skin.getskin("france")
 
-    Dim tivimg As Bitmap = Skin.getskin("icones100transp")
+    Dim SkinIcones As Bitmap = Skin.getskin("icones100transp")
 
-    Dim Skinvent As Bitmap = Skin.getskin("vent")
+    Dim SkinVent As Bitmap = Skin.getskin("vent")
 
     Dim NomDeFichier As String = cheminCourant & "\xml\meteofrance.xml"
-    Dim imw As Integer = v.Width
-    Dim imh As Integer = v.Height
+    Dim imw As Integer = imfr.Width
+    Dim imh As Integer = imfr.Height
     Dim imx As Integer = (OriginalWidth - imw) / 2
     Dim imy As Integer = 60
     Dim r2 As New Rectangle(imx, imy, imw, imh)
 
-    G.DrawImage(v, r2, 0, 0, imw, imh, GraphicsUnit.Pixel, pocketwindV4.attr)
+    G.DrawImage(imfr, r2, 0, 0, imw, imh, GraphicsUnit.Pixel, pocketwindV4.attr)
     Select Case Lparam1
       Case "0"
         DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(33))
@@ -1372,9 +1369,9 @@ Public Class ecrans
       Dim nodeListville As XmlNodeList
       nodeListville = XMLf1.DocumentElement.GetElementsByTagName("v")
 
-      Dim vitess As String
+      Dim VitesseVent As String
       Dim Xcentre As Single, Ycentre As Single
-      Dim marime As Integer
+      Dim LigneIcone As Integer
       For Each noeudville As XmlNode In nodeListville
         prevision = GetAttribut(noeudville, "lat")
 
@@ -1393,27 +1390,27 @@ Public Class ecrans
           ' cover days 0 to 4.
           If noeud.Name = "d" & Lparam1 Then
 
-            vitess = GetAttribut(noeud, "V")
+            VitesseVent = GetAttribut(noeud, "V")
             prevision = GetAttribut(noeud, "I")
 
             rect = New Rectangle(CInt(Ycentre - 30), CInt(Xcentre - 30), 60, 60)
 
-            marime = CInt(Int((CType(prevision, Double) - 1) / 10) + 1)
+            LigneIcone = CInt(Int((CType(prevision, Double) - 1) / 10) + 1)
 
-            noposition = CInt(prevision - (marime - 1) * 10)
+            noposition = CInt(prevision - (LigneIcone - 1) * 10)
 
             ' This sheet uses 60 px cells with the same 10-column numbering as the 100 px icons.
-            G.DrawImage(tivimg, rect, (noposition - 1) * 60, (marime - 1) * 60, 60, 60, GraphicsUnit.Pixel, pocketwindV4.attr)
+            G.DrawImage(SkinIcones, rect, (noposition - 1) * 60, (LigneIcone - 1) * 60, 60, 60, GraphicsUnit.Pixel, pocketwindV4.attr)
 
 
             prevision = GetAttribut(noeud, "S")
 
-            If Not prevision = "" And Not vitess = "" Then
+            If Not prevision = "" And Not VitesseVent = "" Then
               rect = New Rectangle(CInt(Ycentre - 17.5), CInt(Xcentre - 17.5), 35, 35)
 
-              Dim rect2 As Rectangle = GetRectangleVent(prevision, vitess)
+              Dim rect2 As Rectangle = GetRectangleVent(prevision, VitesseVent)
 
-              G.DrawImage(Skinvent, rect, rect2.Left, rect2.Top, rect2.Width, rect2.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
+              G.DrawImage(SkinVent, rect, rect2.Left, rect2.Top, rect2.Width, rect2.Height, GraphicsUnit.Pixel, pocketwindV4.attr)
             End If
           End If
 
@@ -1432,9 +1429,9 @@ Public Class ecrans
       G.Dispose()
 
     End If
-    v.Dispose()
-    tivimg.Dispose()
-    Skinvent.Dispose()
+    imfr.Dispose()
+    SkinIcones.Dispose()
+    SkinVent.Dispose()
   End Sub
   Public Sub meteofrancetemp()
     Dim rect As Rectangle
@@ -1444,16 +1441,16 @@ Public Class ecrans
     G = Graphics.FromImage(BMP)
     G.Clear(CouleurFond)
     Dim prevision As String
-    Dim v As Bitmap = Skin.getskin("france")
+    Dim imfr As Bitmap = Skin.getskin("france")
     Dim NomDeFichier As String = cheminCourant & "\xml\meteofrance.xml"
 
-    Dim imw As Integer = v.Width
-    Dim imh As Integer = v.Height
+    Dim imw As Integer = imfr.Width
+    Dim imh As Integer = imfr.Height
     Dim imx As Integer = (OriginalWidth - imw) / 2
     Dim imy As Integer = 60
     Dim r2 As New Rectangle(imx, imy, imw, imh)
 
-    G.DrawImage(v, r2, 0, 0, imw, imh, GraphicsUnit.Pixel, pocketwindV4.attr)
+    G.DrawImage(imfr, r2, 0, 0, imw, imh, GraphicsUnit.Pixel, pocketwindV4.attr)
     Select Case Lparam1
       Case "0"
         DrawTitre(G, 0, 0, OriginalWidth, pocketwindV4.langage.TXT(33))
@@ -1513,7 +1510,7 @@ Public Class ecrans
       G.Dispose()
 
     End If
-    v.Dispose()
+    imfr.Dispose()
   End Sub
   ''' <summary>
   ''' Tide table of port Lparam1 from xml\portN.xml: a root with the attribute port holding one
@@ -1605,7 +1602,7 @@ Public Class ecrans
 
     DrawTitre(G, 0, 0, OriginalWidth, TitreEcran)
     Dim i, j As Integer
-    Dim lisvichamp As String
+    Dim tampon As String
     Dim NomDeFichier As String = cheminCourant & "\xml\airfrance.xml"
     Dim nodeListairport As XmlNodeList
     If System.IO.File.Exists(NomDeFichier) Then
@@ -1634,9 +1631,9 @@ Public Class ecrans
           If (CType(Airportinfos(champdetri, j), Integer) < CType(Airportinfos(champdetri, j + 1), Integer) And SensTri = -1) Or (CType(Airportinfos(champdetri, j), Integer) > CType(Airportinfos(champdetri, j + 1), Integer) And SensTri = 1) Then
             'inverser les valeurs
             For k As Integer = 1 To 4
-              lisvichamp = CType(Airportinfos(k, j), String)
+              tampon = CType(Airportinfos(k, j), String)
               Airportinfos(k, j) = Airportinfos(k, j + 1)
-              Airportinfos(k, j + 1) = lisvichamp
+              Airportinfos(k, j + 1) = tampon
             Next
           End If
         Next
