@@ -326,7 +326,7 @@ Public Class liste
 
         GradientFill.Fill(G, New Rectangle(10, Y + 15, 20, 20), Color.Orange, Color.Yellow, GradientFill.FillDirection.TopToBottom)
 
-        Dim Largeur() As String
+        Dim Parties() As String
         Using crayon As New Pen(Color.FromArgb(50, 50, 50))
             G.DrawLine(crayon, 0, Y + HZone - 1, Lliste, Y + HZone - 1)
         End Using
@@ -336,9 +336,9 @@ Public Class liste
         Dim Texte As String = N.Attributes(ChampAffiche(LevelCourant)).Value
         If InStr(Texte, "@") > 0 Then
             '*** Ajoute un soustitre
-            Largeur = Texte.Split("@"c)
-            DrawTxt(G, 40, Y + 2, Largeur(0), Color.White, 9, FontStyle.Regular, StringAlignment.Near, 0, 0, False, False, False)
-            DrawTxt(G, 40, Y + 32, Largeur(1), Color.DarkGray, 7, FontStyle.Italic, StringAlignment.Near, 0, 0, False, False, False)
+            Parties = Texte.Split("@"c)
+            DrawTxt(G, 40, Y + 2, Parties(0), Color.White, 9, FontStyle.Regular, StringAlignment.Near, 0, 0, False, False, False)
+            DrawTxt(G, 40, Y + 32, Parties(1), Color.DarkGray, 7, FontStyle.Italic, StringAlignment.Near, 0, 0, False, False, False)
 
         Else
             '*** affiche une ligne avec ajout automatique des ...

@@ -62,8 +62,8 @@ Public Class metar
             End If
 
             ResultString = ""
-            Dim Mois As String
-            Mois = ""
+            Dim Tampon As String
+            Tampon = ""
             j = 0
             NumeroParam = 1
             ' Each line is parsed on its own with a fresh phase counter. A TEMPO, BECMG or FM
@@ -175,11 +175,11 @@ Public Class metar
                                 ' A one-character token (whole miles) is held and put before the
                                 ' following token, and the phase does not advance on it.
                                 If Len(ElementMeteo) = 1 Then
-                                    Mois = ElementMeteo
+                                    Tampon = ElementMeteo
                                 Else
                                     ' "1" then "1/2SM" give "1 1/2SM", and the held value is used once.
-                                    ElementMeteo = Trim(Mois & " " & ElementMeteo)
-                                    Mois = ""
+                                    ElementMeteo = Trim(Tampon & " " & ElementMeteo)
+                                    Tampon = ""
                                     If InStr(ElementMeteo, "SM") <> 0 Then
                                         ElementMeteo = Replace(ElementMeteo, "SM", "")
                                         ElementMeteo = Replace(ElementMeteo, "M", "")
@@ -267,14 +267,14 @@ Public Class metar
                             ' length 9 a three-letter one (BKN015TCU).
                             If Mid(ElementMeteo, 1, 3) = "FEW" Or Mid(ElementMeteo, 1, 3) = "SCT" Or Mid(ElementMeteo, 1, 3) = "BKN" Or Mid(ElementMeteo, 1, 3) = "OVC" Or Mid(ElementMeteo, 1, 3) = "SKC" Or Mid(ElementMeteo, 1, 3) = "NSC" Then
                                 If Len(ElementMeteo) = 8 Then
-                                    Mois = TypeNuage(Mid(ElementMeteo, Len(ElementMeteo) - 1))
-                                    ResultString = ResultString & vbCrLf & Mois & " présents à " & CDbl(Mid(ElementMeteo, 4, 3)) * 100 & " pieds"
+                                    Tampon = TypeNuage(Mid(ElementMeteo, Len(ElementMeteo) - 1))
+                                    ResultString = ResultString & vbCrLf & Tampon & " présents à " & CDbl(Mid(ElementMeteo, 4, 3)) * 100 & " pieds"
                                 ElseIf Len(ElementMeteo) = 9 Then
-                                    Mois = TypeNuage(Mid(ElementMeteo, Len(ElementMeteo) - 2))
-                                    ResultString = ResultString + Mois & " présents à " & CDbl(Mid(ElementMeteo, 4, 3)) * 100 & " pieds" & vbCrLf
+                                    Tampon = TypeNuage(Mid(ElementMeteo, Len(ElementMeteo) - 2))
+                                    ResultString = ResultString + Tampon & " présents à " & CDbl(Mid(ElementMeteo, 4, 3)) * 100 & " pieds" & vbCrLf
                                 ElseIf Len(ElementMeteo) = 6 Then
-                                    Mois = TypeNuage(Mid(ElementMeteo, 1, 3))
-                                    ResultString = ResultString & vbCrLf & Mois & " présents à " & CDbl(Mid(ElementMeteo, 4, 3)) * 100 & " pieds"
+                                    Tampon = TypeNuage(Mid(ElementMeteo, 1, 3))
+                                    ResultString = ResultString & vbCrLf & Tampon & " présents à " & CDbl(Mid(ElementMeteo, 4, 3)) * 100 & " pieds"
                                 ElseIf ElementMeteo = "SKC" Then
                                     ResultString = ResultString & vbCrLf & "Pas de nuage."
                                 ElseIf ElementMeteo = "NSC" Then
@@ -286,9 +286,9 @@ Public Class metar
                                 j = j - 1
                                 NumeroParam = NumeroParam + 1
                             End If
-                            ' Mois is reused as scratch and must be empty before the next
+                            ' Tampon must be empty before the next
                             ' visibility token is joined to it.
-                            Mois = ""
+                            Tampon = ""
                         Case 9
                             If Mid(ElementMeteo, Len(ElementMeteo)) = "Z" Then
                                 If Mid(ElementMeteo, 1, 2) = "TX" Then
@@ -320,12 +320,12 @@ Public Class metar
         Dim NumeroParam As Int32
         Dim Sequence() As String
         Dim j As Integer
-        Dim ElementMeteo, Mois As String
+        Dim ElementMeteo, Tampon As String
         Try
             ChaineMETAR = Replace(ChaineMETAR, vbLf & " ", "")
             ChaineMETAR = Trim("METAR " + ChaineMETAR.Replace("AUTO ", ""))
             ResultString = ""
-            Mois = ""
+            Tampon = ""
             j = 0
             NumeroParam = 1
             Sequence = ChaineMETAR.Split(New Char() {" "})
@@ -350,9 +350,9 @@ Public Class metar
                         ' The unit label for speed and gust depends only on whether KT appears in
                         ' the token; otherwise it is MPS, metres per second.
                         If InStr(ElementMeteo, "KT") Then
-                            Mois = " noeuds"
+                            Tampon = " noeuds"
                         Else
-                            Mois = " m/s"
+                            Tampon = " m/s"
                         End If
                         If Mid(ElementMeteo, 1, 3) = "VRB" Then
                             ResultString = ResultString & "Vent variable "
@@ -361,14 +361,14 @@ Public Class metar
                             ResultString = ResultString & " (" & Mid(ElementMeteo, 1, 3) & "°)"
                         End If
 
-                        ResultString = ResultString & " soufflant à " & Mid(ElementMeteo, 4, 2) & Mois
+                        ResultString = ResultString & " soufflant à " & Mid(ElementMeteo, 4, 2) & Tampon
 
                         If InStr(ElementMeteo, "G") > 0 Then
-                            ResultString = ResultString & vbCrLf & "avec des rafales à " & Mid(ElementMeteo, InStr(ElementMeteo, "G") + 1, 2) & Mois
+                            ResultString = ResultString & vbCrLf & "avec des rafales à " & Mid(ElementMeteo, InStr(ElementMeteo, "G") + 1, 2) & Tampon
                         End If
 
                         NumeroParam = NumeroParam + 1
-                        Mois = ""
+                        Tampon = ""
                     Case 4
                         If Len(ElementMeteo) = 7 And Mid(ElementMeteo, 4, 1) = "V" Then
                             ResultString = ResultString + " et tournant " & "de " & Secteurs(CInt(Mid(ElementMeteo, 1, 3) / 22.5))
@@ -389,11 +389,11 @@ Public Class metar
                             NumeroParam = 9
                         Else
                             If Len(ElementMeteo) = 1 Then
-                                Mois = ElementMeteo
+                                Tampon = ElementMeteo
                             Else
                                 ' "1" then "1/2SM" give "1 1/2SM", and the held value is used once.
-                                ElementMeteo = Trim(Mois & " " & ElementMeteo)
-                                Mois = ""
+                                ElementMeteo = Trim(Tampon & " " & ElementMeteo)
+                                Tampon = ""
                                 If InStr(ElementMeteo, "SM") <> 0 Then
                                     ElementMeteo = Replace(ElementMeteo, "SM", "")
                                     ElementMeteo = Replace(ElementMeteo, "M", "")
@@ -462,11 +462,11 @@ Public Class metar
                     Case 8
                         If Mid(ElementMeteo, 1, 3) = "FEW" Or Mid(ElementMeteo, 1, 3) = "SCT" Or Mid(ElementMeteo, 1, 3) = "BKN" Or Mid(ElementMeteo, 1, 3) = "OVC" Or Mid(ElementMeteo, 1, 3) = "SKC" Or Mid(ElementMeteo, 1, 3) = "NSC" Or InStr(ElementMeteo, "TCU") > 0 Then
                             If Len(ElementMeteo) = 8 Then
-                                Mois = TypeNuage(Mid(ElementMeteo, Len(ElementMeteo) - 1))
-                                ResultString = ResultString & Mois & " présents à " & CDbl(Mid(ElementMeteo, 4, 3)) * 100 & " pieds" & vbCrLf
+                                Tampon = TypeNuage(Mid(ElementMeteo, Len(ElementMeteo) - 1))
+                                ResultString = ResultString & Tampon & " présents à " & CDbl(Mid(ElementMeteo, 4, 3)) * 100 & " pieds" & vbCrLf
                             ElseIf Len(ElementMeteo) = 9 Then
-                                Mois = TypeNuage(Mid(ElementMeteo, Len(ElementMeteo) - 2))
-                                ResultString = ResultString + Mois + " présents"
+                                Tampon = TypeNuage(Mid(ElementMeteo, Len(ElementMeteo) - 2))
+                                ResultString = ResultString + Tampon + " présents"
                                 ' With "///" the height is not reported, so only the cloud type is
                                 ' written.
                                 If InStr(ElementMeteo, "///") = 0 Then
@@ -474,8 +474,8 @@ Public Class metar
                                 End If
                                 ResultString = ResultString & vbCrLf
                             ElseIf Len(ElementMeteo) = 6 Then
-                                Mois = TypeNuage(Mid(ElementMeteo, 1, 3))
-                                ResultString = ResultString + Mois + " présents à " + CStr(CDbl(Mid(ElementMeteo, 4, 3)) * 100) & " pieds" & vbCrLf
+                                Tampon = TypeNuage(Mid(ElementMeteo, 1, 3))
+                                ResultString = ResultString + Tampon + " présents à " + CStr(CDbl(Mid(ElementMeteo, 4, 3)) * 100) & " pieds" & vbCrLf
                             ElseIf ElementMeteo = "SKC" Then
                                 ResultString = ResultString & "Pas de nuage." & vbCrLf
                             ElseIf ElementMeteo = "NSC" Then
@@ -491,33 +491,33 @@ Public Class metar
                         ' "M05/M07" gives -5 and -7, because a three-character part starts with M
                         ' and is negated. "12/08" gives 12 and 8. A token without "/" throws on
                         ' index 1, and the whole decode ends in the catch.
-                        Mois = ElementMeteo.Split(New Char() {"/"})(0)
-                        If Len(Mois) = 3 Then Mois = -CInt(Mid(Mois, 2)) _
-                                Else : Mois = CInt(Mid(Mois, 1))
-                        ResultString = ResultString + "Température " + Mois + _
+                        Tampon = ElementMeteo.Split(New Char() {"/"})(0)
+                        If Len(Tampon) = 3 Then Tampon = -CInt(Mid(Tampon, 2)) _
+                                Else : Tampon = CInt(Mid(Tampon, 1))
+                        ResultString = ResultString + "Température " + Tampon + _
                                         "°C, "
-                        Mois = ElementMeteo.Split(New Char() {"/"})(1)
-                        If Len(Mois) = 3 Then Mois = -CInt(Mid(Mois, 2)) _
-                                Else : Mois = CInt(Mid(Mois, 1))
+                        Tampon = ElementMeteo.Split(New Char() {"/"})(1)
+                        If Len(Tampon) = 3 Then Tampon = -CInt(Mid(Tampon, 2)) _
+                                Else : Tampon = CInt(Mid(Tampon, 1))
                         ResultString = ResultString + "point de rosée " + _
-                        Mois + "°C, "
-                        Mois = ""
+                        Tampon + "°C, "
+                        Tampon = ""
                         NumeroParam = NumeroParam + 1
                     Case 10
                         If Mid(ElementMeteo, 1, 1) = "Q" Then
-                            Mois = Mid(ElementMeteo, 2, 4)
+                            Tampon = Mid(ElementMeteo, 2, 4)
                         ElseIf Mid(ElementMeteo, 1, 1) = "A" Then
                             ' Hundredths of an inch of mercury to hPa: A2992 gives Int(2992 ×
                             ' 33.86) / 100 = 1013.09, shown as 1013.
-                            Mois = Int(CInt(Mid(ElementMeteo, 2, 4)) * 33.86) / 100
+                            Tampon = Int(CInt(Mid(ElementMeteo, 2, 4)) * 33.86) / 100
                         ElseIf Mid(ElementMeteo, 1, 3) = "SLP" Then
                             ' SLP132 gives 1000 + 13.2 = 1013.2, shown as 1013.
-                            Mois = 1000 + CInt(Mid(ElementMeteo, 4, 3)) / 10
+                            Tampon = 1000 + CInt(Mid(ElementMeteo, 4, 3)) / 10
                         End If
-                        ' If the token starts with none of Q, A or SLP, Mois is still empty here.
+                        ' If the token starts with none of Q, A or SLP, Tampon is still empty here.
                         ' CInt then throws, and the decode ends in the catch.
                         ResultString = ResultString + "pression " + _
-                                CStr(CInt(Mois)) + " Hpa." & vbCrLf
+                                CStr(CInt(Tampon)) + " Hpa." & vbCrLf
                         NumeroParam = NumeroParam + 1
                     Case Else
                         Exit Do
