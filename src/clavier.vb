@@ -134,7 +134,6 @@ Partial Public Class clavier
             Me.LeClavier(3) = "QSDFGHJKLM"
             Me.LeClavier(4) = "WXCVBN++##"
         Else
-            LeClavier(1) = "1234567890"
             Me.LeClavier(2) = "QWERTYUIOP"
             Me.LeClavier(3) = "ASDFGHJKLZ"
             Me.LeClavier(4) = "XCVBNM++##"
@@ -181,7 +180,7 @@ Partial Public Class clavier
         G.DrawString(Lettre, Me.F, Brushes.White, (col - 1) * 48 + 24 - X / 2, Yclavier + (lig - 1) * 55 + 8)
     End Sub
     Private Sub drawSpace(ByVal G As Graphics, ByVal OnOff As Boolean)
-        Dim X As Integer, Y As Integer
+        Dim X As Integer
         Dim Dsource As Rectangle
         Dim Ddest As Rectangle
 
@@ -195,7 +194,7 @@ Partial Public Class clavier
 
     End Sub
     Private Sub drawBackSpace(ByVal G As Graphics, ByVal OnOff As Boolean)
-        Dim X As Integer, Y As Integer
+        Dim X As Integer
         Dim Dsource As Rectangle
         Dim Ddest As Rectangle
 

@@ -21,7 +21,6 @@ Partial Public Class menus
     ''' </summary>
     Private BMP(NBmenus) As TitreImages
     Private ZonesClick As New ArrayList()
-    Private Zdn As ZoneClickable
     Private Structure ZoneClickable
         Dim Menu As Integer
         Dim zone As Rectangle

@@ -17,7 +17,6 @@ Public Class zones
     End Structure
 
     Public ZonesClick As New Collections.ArrayList
-    Private Zdn As ZoneClickable
 
     Public Sub Clear()
         debugme("CLEARZONE !")
