@@ -508,7 +508,7 @@ Public Class ecrans
                     SecteurVent = VGetXMLvalue(Xmld, "/root/heure[@numero=" & j & "]/S")
 
                     Dim rectsrc As Rectangle = GetRectangleVent(SecteurVent, VitesseVent)
-                    rect = New Rectangle(CInt(tx - largeurtexte / 2 + 5), CInt(TXTy + 15 + 5), largeurtexte - 10, largeurtexte - 10)
+                    rect = New Rectangle(CInt(tx - largeurtexte / 2 + 5), TXTy + 15 + 5, largeurtexte - 10, largeurtexte - 10)
                     G.DrawImage(vent, rect, rectsrc.Left, rectsrc.Top, rectsrc.Width, rectsrc.Height, GraphicsUnit.Pixel, attr)
 
                     If CouleurVent(VitesseVent) <> Nothing Then
@@ -1375,15 +1375,14 @@ Public Class ecrans
       For Each noeudville As XmlNode In nodeListville
         prevision = GetAttribut(noeudville, "lat")
 
-        ' Xcentre receives the vertical position from latitude and Ycentre the horizontal one from
-        ' longitude, using the same mapping as the airport map. The rectangles below therefore
-        ' pass Ycentre as X.
-        Xcentre = CSng(((CType(prevision, Double) - 41.365) / 9.722))
-        Xcentre = Int(imh - Xcentre * imh) + 60
+        ' Ycentre comes from latitude and Xcentre from longitude, with the same mapping as the
+        ' airport map.
+        Ycentre = CSng(((CType(prevision, Double) - 41.365) / 9.722))
+        Ycentre = Int(imh - Ycentre * imh) + 60
         prevision = GetAttribut(noeudville, "lon")
 
-        Ycentre = CSng(((CType(prevision, Double) - -5.139) / 14.698))
-        Ycentre = Int(Ycentre * imw) + imx
+        Xcentre = CSng(((CType(prevision, Double) - -5.139) / 14.698))
+        Xcentre = Int(Xcentre * imw) + imx
 
         For Each noeud As XmlNode In noeudville.ChildNodes
           ' Each city holds one child per day, named "d" followed by Lparam1. The titles above
@@ -1393,7 +1392,7 @@ Public Class ecrans
             VitesseVent = GetAttribut(noeud, "V")
             prevision = GetAttribut(noeud, "I")
 
-            rect = New Rectangle(CInt(Ycentre - 30), CInt(Xcentre - 30), 60, 60)
+            rect = New Rectangle(CInt(Xcentre - 30), CInt(Ycentre - 30), 60, 60)
 
             LigneIcone = CInt(Int((CType(prevision, Double) - 1) / 10) + 1)
 
@@ -1406,7 +1405,7 @@ Public Class ecrans
             prevision = GetAttribut(noeud, "S")
 
             If Not prevision = "" And Not VitesseVent = "" Then
-              rect = New Rectangle(CInt(Ycentre - 17.5), CInt(Xcentre - 17.5), 35, 35)
+              rect = New Rectangle(CInt(Xcentre - 17.5), CInt(Ycentre - 17.5), 35, 35)
 
               Dim rect2 As Rectangle = GetRectangleVent(prevision, VitesseVent)
 
@@ -1473,25 +1472,25 @@ Public Class ecrans
       For Each noeudville As XmlNode In nodeListville
         prevision = GetAttribut(noeudville, "lat")
 
-        Xcentre = CSng(((CType(prevision, Double) - 41.365) / 9.722))
-        Xcentre = Int(imh - Xcentre * imh) + 60
+        Ycentre = CSng(((CType(prevision, Double) - 41.365) / 9.722))
+        Ycentre = Int(imh - Ycentre * imh) + 60
         prevision = GetAttribut(noeudville, "lon")
 
-        Ycentre = CSng(((CType(prevision, Double) - -5.139) / 14.698))
-        Ycentre = Int(Ycentre * imw) + imx
+        Xcentre = CSng(((CType(prevision, Double) - -5.139) / 14.698))
+        Xcentre = Int(Xcentre * imw) + imx
 
         For Each noeud As XmlNode In noeudville.ChildNodes
           If noeud.Name = "d" & Lparam1 Then
             prevision = GetAttribut(noeud, "T")
 
             ' The temperature disc is 50 px, centred on the city.
-            rect = New Rectangle(CInt(Ycentre - 25), CInt(Xcentre - 25), 50, 50)
+            rect = New Rectangle(CInt(Xcentre - 25), CInt(Ycentre - 25), 50, 50)
 
             G.FillEllipse(New SolidBrush(CouleurTemp(prevision)), rect)
 
             G.DrawEllipse(New Pen(Color.White, 3), rect)
 
-            DrawTxt(G, CInt(Ycentre - 25), CInt(Xcentre - 25), prevision, Color.Black, 9, FontStyle.Bold, StringAlignment.Center, 50, 50, False, True, True)
+            DrawTxt(G, CInt(Xcentre - 25), CInt(Ycentre - 25), prevision, Color.Black, 9, FontStyle.Bold, StringAlignment.Center, 50, 50, False, True, True)
 
           End If
 
