@@ -10,7 +10,7 @@ Public Class config
         ' chercher le num du Favori à mettre à jour
         '------------------------------------------
         Dim racine As System.Xml.XmlNode
-        Dim node2 As System.Xml.XmlElement = Nothing
+        Dim NouveauFavori As System.Xml.XmlElement = Nothing
         Dim Listenoeud As System.Xml.XmlNodeList
         Dim ok As Boolean
 
@@ -22,20 +22,20 @@ Public Class config
             racine = xml.DocumentElement
             Listenoeud = xml.GetElementsByTagName("favori")
 
-            Dim noeud1 As System.Xml.XmlNode
-            For Each noeud1 In Listenoeud
-                If CInt(noeud1.Attributes("numero").Value) = Numero Then
-                    noeud1.Attributes("code").Value = CodeVille
-                    noeud1.Attributes("ville").Value = NomVille
+            Dim favori As System.Xml.XmlNode
+            For Each favori In Listenoeud
+                If CInt(favori.Attributes("numero").Value) = Numero Then
+                    favori.Attributes("code").Value = CodeVille
+                    favori.Attributes("ville").Value = NomVille
                     ok = True
                 End If
             Next
             If Not ok Then
-                node2 = xml.CreateElement("favori")
-                node2.SetAttribute("numero", Numero)
-                node2.SetAttribute("code", CodeVille)
-                node2.SetAttribute("ville", NomVille)
-                racine.AppendChild(node2)
+                NouveauFavori = xml.CreateElement("favori")
+                NouveauFavori.SetAttribute("numero", Numero)
+                NouveauFavori.SetAttribute("code", CodeVille)
+                NouveauFavori.SetAttribute("ville", NomVille)
+                racine.AppendChild(NouveauFavori)
 
             End If
 
@@ -52,11 +52,10 @@ Public Class config
     End Sub
 
     Public Sub SaveConfig(ByVal section As String, ByVal champ As String, ByVal attribut As String, ByVal Valeur As String)
-        Dim node2 As System.Xml.XmlNode
+        Dim noeud As System.Xml.XmlNode
         Dim xml As New System.Xml.XmlDocument
         Dim pathconfig As String = cheminCourant & "\config\config.xml"
 
-        Dim node1 As System.Xml.XmlElement = Nothing
         Dim racine As System.Xml.XmlNode
         Dim Listenoeud As System.Xml.XmlNodeList
 
@@ -73,9 +72,9 @@ Public Class config
         ' on the child.
         Listenoeud = xml.DocumentElement.GetElementsByTagName(section)
         For Each racine In Listenoeud
-            For Each node2 In racine
-                If node2.Name = champ Then
-                    node2.Attributes(attribut).Value = Valeur
+            For Each noeud In racine
+                If noeud.Name = champ Then
+                    noeud.Attributes(attribut).Value = Valeur
                 End If
             Next
         Next

@@ -1710,15 +1710,15 @@ Public Class ecrans
     Dim xmlH As New XmlDocument
     Dim xml As New xmlfile
     Dim XmlNodeNow As XmlElement = Nothing
-    Dim fnom As String
-    If InStr(code, "FR") = 1 Then fnom = "\config\historique.xml" Else fnom = "\config\historiquew.xml"
-    If xml.load(fnom) Then
+    Dim fichier As String
+    If InStr(code, "FR") = 1 Then fichier = "\config\historique.xml" Else fichier = "\config\historiquew.xml"
+    If xml.load(fichier) Then
       xmlH = xml.getxml
     Else
       ' With no history file, a fresh root is created carrying the current time.
       xmlH.LoadXml("<root date='" & Now & "'></root>")
     End If
-    Dim data As XmlNode = xmlH.DocumentElement
+    Dim racine As XmlNode = xmlH.DocumentElement
     Dim nodeListNow As XmlNodeList
     nodeListNow = xmlH.GetElementsByTagName("ville")
     Dim noeud As XmlNode
@@ -1727,7 +1727,7 @@ Public Class ecrans
     For Each noeud In nodeListNow
       If noeud.Attributes("code").Value = code Then
         Try
-          data.RemoveChild(noeud)
+          racine.RemoveChild(noeud)
           Exit For
 
         Catch ex As Exception
@@ -1744,7 +1744,7 @@ Public Class ecrans
     XmlNodeNow.SetAttribute("code", code)
     XmlNodeNow.SetAttribute("ville", ville)
     ' The newest entry always goes first under the root, with numero 1.
-    data.InsertBefore(XmlNodeNow, data.FirstChild)
+    racine.InsertBefore(XmlNodeNow, racine.FirstChild)
     xml.SaveTo(xmlH)
     xml = Nothing
     xmlH = Nothing

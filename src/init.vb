@@ -101,7 +101,7 @@ Public Class init
             monfich.SaveTo(monXML)
         End If
 
-        Dim trouve2 As Boolean = False
+        Dim ServeurTrouve As Boolean = False
         If monfich.load("\config\config.xml") Then
             InitInfo("Checking licence...")
             monXML = monfich.getxml
@@ -133,11 +133,11 @@ Public Class init
                 For Each element As XmlNode In config
                     Select Case element.Name
                         Case "serveur"
-                            trouve2 = True
+                            ServeurTrouve = True
                     End Select
                 Next
             Next
-            If trouve2 = False Then
+            If ServeurTrouve = False Then
                 Dim config As XmlElement = monXML.CreateElement("serveur")
                 config.SetAttribute("numero", "1")
                 nodelist(0).AppendChild(config)

@@ -718,16 +718,16 @@ Public Class metar
 
         Dim root As System.Xml.XmlNode = xmldoc.DocumentElement
 
-        Dim xn As System.Xml.XmlNodeList
-        xn = xmldoc.GetElementsByTagName("aeroport")
-        Dim xn1 As System.Xml.XmlNode
+        Dim aeroports As System.Xml.XmlNodeList
+        aeroports = xmldoc.GetElementsByTagName("aeroport")
+        Dim aeroport As System.Xml.XmlNode
 
-        For Each xn1 In xn
+        For Each aeroport In aeroports
 
-            If xn1.Attributes("code").Value = code Then
+            If aeroport.Attributes("code").Value = code Then
                 Try
                     ' The entry is the root's child; the list is live, so the loop ends here.
-                    root.RemoveChild(xn1)
+                    root.RemoveChild(aeroport)
                     Exit For
                 Catch ex As Exception
                     Return
