@@ -12,7 +12,7 @@ Partial Public Class BoxOuiNon
         End Get
 
     End Property
-    Private Shared splash As FormOuiNon = Nothing
+    Private Shared boite As FormOuiNon = Nothing
     ''' <summary>
     ''' OuiNon
     ''' </summary>
@@ -31,21 +31,21 @@ Partial Public Class BoxOuiNon
         Dim newThread As Thread = New Thread(New ThreadStart(AddressOf go))
         newThread.Start()
 
-        ' Polls every 500 ms: splash stays Nothing until the other thread has created it, and
+        ' Polls every 500 ms: boite stays Nothing until the other thread has created it, and
         ' bouton stays empty until a button sets it.
         Do
             Thread.Sleep(500)
-        Loop While splash Is Nothing OrElse splash.bouton = ""
-        _reponse = splash.bouton
+        Loop While boite Is Nothing OrElse boite.bouton = ""
+        _reponse = boite.bouton
         Debug.WriteLine("Reponse = " & _reponse)
-        Me.CloseSplash()
+        Me.FermeBoite()
     End Sub
 
     Private Sub go()
 
-        splash = New FormOuiNon(question, mode)
-        splash.bouton = ""
-        Application.Run(splash)
+        boite = New FormOuiNon(question, mode)
+        boite.bouton = ""
+        Application.Run(boite)
 
 
     End Sub
@@ -60,9 +60,9 @@ Partial Public Class BoxOuiNon
     ''' <summary>
     ''' Closes the box on its own thread and forgets it, so the next box waits for its own form.
     ''' </summary>
-    Private Sub CloseSplash()
-        splash.Invoke(New EventHandler(AddressOf splash.KillMe))
-        splash = Nothing
+    Private Sub FermeBoite()
+        boite.Invoke(New EventHandler(AddressOf boite.KillMe))
+        boite = Nothing
     End Sub
 
     

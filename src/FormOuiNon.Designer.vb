@@ -9,13 +9,13 @@ Partial Class FormOuiNon
 
     Private Sub InitializeComponent()
         '
-        'SplashForm
+        'FormOuiNon
         '
         Me.SuspendLayout()
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Inherit
         Me.ClientSize = New System.Drawing.Size(240, 320)
         Me.Location = New System.Drawing.Point(0, 0)
-        Me.Name = "SplashForm"
+        Me.Name = "FormOuiNon"
         Me.WindowState = System.Windows.Forms.FormWindowState.Maximized
         Me.ResumeLayout(False)
 

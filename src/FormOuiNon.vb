@@ -1,16 +1,10 @@
 Public Class FormOuiNon
     Public bouton As String
 
-    Private Const kNumAnimationCells As Integer = 8
-
-    Private bmpSplash As Bitmap
     Private BMPmain As Bitmap
 
     Private g As Graphics
-    Private splashRegion As Rectangle
-    Private splashSrc As Rectangle
-    Private redrawSrc As Rectangle
-    Private Echelle As Single
+    Private ZoneBoite As Rectangle
 
     Private rectYes As Rectangle
     Private rectNo As Rectangle
@@ -43,8 +37,8 @@ Public Class FormOuiNon
             DrawBouton(gx, rectOK, "OK", Color.Green)
         End If
         gx.Dispose()
-        AddHandler Me.Load, AddressOf SplashForm_Load
-        AddHandler Me.MouseUp, AddressOf SplashForm_MouseUp
+        AddHandler Me.Load, AddressOf FormOuiNon_Load
+        AddHandler Me.MouseUp, AddressOf FormOuiNon_MouseUp
     End Sub
 
     Private Sub DrawBouton(ByVal gx As Graphics, ByVal r As Rectangle, ByVal texte As String, ByVal couleur As Color)
@@ -52,7 +46,7 @@ Public Class FormOuiNon
         DrawTxt(gx, r.X, r.Y, texte, Color.White, 10, FontStyle.Bold, StringAlignment.Center, r.Width, r.Height)
     End Sub
 
-    Private Sub SplashForm_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub FormOuiNon_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Set the display text.
         Me.Text = ""
         Me.MaximizeBox = False
@@ -62,18 +56,13 @@ Public Class FormOuiNon
         Me.WindowState = FormWindowState.Maximized
         Me.Menu = Nothing
 
-        splashRegion.X = (Screen.PrimaryScreen.Bounds.Width - BMPmain.Width) / 2
-        splashRegion.Y = (Screen.PrimaryScreen.Bounds.Height - BMPmain.Height) / 3
-        splashRegion.Width = BMPmain.Width
-        splashRegion.Height = BMPmain.Height
-
-        splashSrc.X = 0
-        splashSrc.Y = 0
-        splashSrc.Width = BMPmain.Width
-        splashSrc.Height = BMPmain.Height
+        ZoneBoite.X = (Screen.PrimaryScreen.Bounds.Width - BMPmain.Width) / 2
+        ZoneBoite.Y = (Screen.PrimaryScreen.Bounds.Height - BMPmain.Height) / 3
+        ZoneBoite.Width = BMPmain.Width
+        ZoneBoite.Height = BMPmain.Height
 
         g = Me.CreateGraphics()
-        g.SetClip(splashRegion)
+        g.SetClip(ZoneBoite)
 
         Draw(True)
     End Sub
@@ -110,35 +99,35 @@ Public Class FormOuiNon
         SyncLock Me
             If (bFullImage) Then
                 Cursor.Current = Cursors.Default
-                dessin.DrawAlpha(g, BMPmain, 210, splashRegion.X, splashRegion.Y)
+                dessin.DrawAlpha(g, BMPmain, 210, ZoneBoite.X, ZoneBoite.Y)
             End If
 
         End SyncLock
     End Sub
 
-    Private Sub SplashForm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub FormOuiNon_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 
     End Sub
 
-    Private Sub SplashForm_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub FormOuiNon_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If _Mode = "ouinon" Then
             'Si clic dans bouton YES
-            If e.X > rectYes.X + splashRegion.X And e.X < rectYes.X + splashRegion.X + rectYes.Width Then
-                If e.Y > rectYes.Y + splashRegion.Y And e.Y < rectYes.Y + splashRegion.Y + rectYes.Height Then
+            If e.X > rectYes.X + ZoneBoite.X And e.X < rectYes.X + ZoneBoite.X + rectYes.Width Then
+                If e.Y > rectYes.Y + ZoneBoite.Y And e.Y < rectYes.Y + ZoneBoite.Y + rectYes.Height Then
                     bouton = "YES"
                 End If
             End If
 
             'Si clic dans bouton NO
-            If e.X > rectNo.X + splashRegion.X And e.X < rectNo.X + splashRegion.X + rectNo.Width Then
-                If e.Y > rectNo.Y + splashRegion.Y And e.Y < rectNo.Y + splashRegion.Y + rectNo.Height Then
+            If e.X > rectNo.X + ZoneBoite.X And e.X < rectNo.X + ZoneBoite.X + rectNo.Width Then
+                If e.Y > rectNo.Y + ZoneBoite.Y And e.Y < rectNo.Y + ZoneBoite.Y + rectNo.Height Then
                     bouton = "NO"
                 End If
             End If
         Else
             'Si clic dans bouton OK
-            If e.X > rectOK.X + splashRegion.X And e.X < rectOK.X + splashRegion.X + rectOK.Width Then
-                If e.Y > rectOK.Y + splashRegion.Y And e.Y < rectOK.Y + splashRegion.Y + rectOK.Height Then
+            If e.X > rectOK.X + ZoneBoite.X And e.X < rectOK.X + ZoneBoite.X + rectOK.Width Then
+                If e.Y > rectOK.Y + ZoneBoite.Y And e.Y < rectOK.Y + ZoneBoite.Y + rectOK.Height Then
                     bouton = "OK"
 
                 End If
