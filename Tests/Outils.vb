@@ -26,7 +26,7 @@ Module Outils
         Next
         cheminCourant = d
         If demarre Then
-            Dim a As New init
+            Dim demarrage As New init
         End If
         Return d
     End Function

@@ -97,7 +97,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         If Configuration.Autodcnx Then
-            ConnexionManager.Disconnect()
+            connexionmanager.Disconnect()
         End If
         Dim cfg As New config
         cfg.Nettoyage(True, True, 2)
@@ -126,9 +126,9 @@ Partial Public Class Form1
 
         Me.fTimerGlobal = New Timer
         fTimerGlobal.Interval = 300000
-        AddHandler fTimerGlobal.Tick, AddressOf fTimerglobal_Tick
+        AddHandler fTimerGlobal.Tick, AddressOf fTimerGlobal_Tick
 
-        AddHandler fTimer.Tick, AddressOf timer1_Tick
+        AddHandler fTimer.Tick, AddressOf fTimer_Tick
         fTimer.Enabled = True
 
     End Sub
@@ -263,7 +263,7 @@ Partial Public Class Form1
                 Dim gQuit As Graphics = Me.CreateGraphics
                 gQuit.Clear(Color.Black)
                 dessin.DrawTxt(gQuit, 0, 100, "BYE BYE !", Color.White, 11, FontStyle.Bold, StringAlignment.Center, Screen.PrimaryScreen.WorkingArea.Width, 0, False, False, False)
-                If Configuration.Autodcnx Then ConnexionManager.Disconnect()
+                If Configuration.Autodcnx Then connexionmanager.Disconnect()
                 Dim cfg As New config
                 cfg.Nettoyage(True, True, 2)
                 cfg = Nothing
@@ -930,11 +930,11 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub fTimerglobal_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub fTimerGlobal_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
     End Sub
 
 
-    Private Sub timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub fTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
 
 
         ' The timer interval doubles as a state code: 1001 shows the language screen, 1002 saves
@@ -1300,15 +1300,15 @@ Partial Public Class Form1
             End Using
             Dim box As BoxOuiNon
             ' The user is asked before connecting only when automatic connection is off.
-            If ConnexionManager.IsConnected Then
+            If connexionmanager.IsConnected Then
                 debugme("Connexion effectuée !")
             Else
                 If Configuration.Autocnx Then
-                    okdownload = ConnexionManager.Connect
+                    okdownload = connexionmanager.Connect
                 Else
                     box = New BoxOuiNon(langage.TXT(51), "ouinon")
                     If box.reponse = "YES" Then
-                        okdownload = ConnexionManager.Connect
+                        okdownload = connexionmanager.Connect
                     Else
                         okdownload = False
                     End If

@@ -97,12 +97,12 @@ Public Class toolbar
 
                     ' Four black copies offset by one pixel diagonally, then white on top, give
                     ' the label an outline.
-                    DrawTxt(Ecran, ScreenWidth / Nbcases * (I - 1) + 1, 1, Boutons(I).Texte, Color.Black, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / Nbcases, 80 * Echelle, False, False, False)
-                    DrawTxt(Ecran, ScreenWidth / Nbcases * (I - 1) + 1, -1, Boutons(I).Texte, Color.Black, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / Nbcases, 80 * Echelle, False, False, False)
-                    DrawTxt(Ecran, ScreenWidth / Nbcases * (I - 1) - 1, 1, Boutons(I).Texte, Color.Black, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / Nbcases, 80 * Echelle, False, False, False)
-                    DrawTxt(Ecran, ScreenWidth / Nbcases * (I - 1) - 1, -1, Boutons(I).Texte, Color.Black, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / Nbcases, 80 * Echelle, False, False, False)
+                    DrawTxt(Ecran, ScreenWidth / NBcases * (I - 1) + 1, 1, Boutons(I).Texte, Color.Black, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / NBcases, 80 * Echelle, False, False, False)
+                    DrawTxt(Ecran, ScreenWidth / NBcases * (I - 1) + 1, -1, Boutons(I).Texte, Color.Black, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / NBcases, 80 * Echelle, False, False, False)
+                    DrawTxt(Ecran, ScreenWidth / NBcases * (I - 1) - 1, 1, Boutons(I).Texte, Color.Black, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / NBcases, 80 * Echelle, False, False, False)
+                    DrawTxt(Ecran, ScreenWidth / NBcases * (I - 1) - 1, -1, Boutons(I).Texte, Color.Black, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / NBcases, 80 * Echelle, False, False, False)
 
-                    DrawTxt(Ecran, ScreenWidth / Nbcases * (I - 1), 0, Boutons(I).Texte, Color.White, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / Nbcases, 80 * Echelle, False, False, False)
+                    DrawTxt(Ecran, ScreenWidth / NBcases * (I - 1), 0, Boutons(I).Texte, Color.White, Boutons(I).Taille, FontStyle.Bold, StringAlignment.Center, ScreenWidth / NBcases, 80 * Echelle, False, False, False)
                 End If
             Next
         End If
