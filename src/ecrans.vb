@@ -104,19 +104,19 @@ Public Class ecrans
         For NombreCode As Integer = 0 To arrayCodes.Length - 2
           Xmld2 = New XmlDocument
           Xmld2.LoadXml("<root></root>")
-          Dim nodr As XmlNode = Xmld2.DocumentElement
+          Dim racine As XmlNode = Xmld2.DocumentElement
 
           ' Piece 0 is the code that names the output file and piece 1 the current conditions,
           ' with 15 "/" fields. Pieces 2 to 6 are the five days, with 17 fields each. Pieces 7
           ' onward are one hour each, with 10 fields. A record with fewer pieces or fields throws
           ' in this loop; only the file read above sits in a Try.
-          Dim array() As String = arrayCodes(NombreCode).Split("{")
-          arrayjours = array(1).Split("/")
+          Dim Pieces() As String = arrayCodes(NombreCode).Split("{")
+          arrayjours = Pieces(1).Split("/")
 
 
           ' noeud now
           Dim noeud_parent As XmlElement = Xmld2.CreateElement("now")
-          nodr.AppendChild(noeud_parent)
+          racine.AppendChild(noeud_parent)
 
           Dim noeud_enfant As XmlElement = Xmld2.CreateElement("C")
           ' InnerXml parses each field as markup, so a field holding < or & must already be
@@ -181,14 +181,14 @@ Public Class ecrans
           noeud_parent.AppendChild(noeud_enfant)
 
           For index As Integer = 2 To 6
-            arrayjours = array(index).Split("/")
+            arrayjours = Pieces(index).Split("/")
 
 
             noeud_parent = Xmld2.CreateElement("jours")
             ' Day nodes are numbered 0 to 4, while hour nodes below start at 1 (index - 6). The
             ' XPath lookups in the drawing code depend on these two bases.
             noeud_parent.SetAttribute("numero", index - 2)
-            nodr.AppendChild(noeud_parent)
+            racine.AppendChild(noeud_parent)
             noeud_enfant = Xmld2.CreateElement("day")
             noeud_enfant.InnerXml = arrayjours(0)
             noeud_parent.AppendChild(noeud_enfant)
@@ -262,11 +262,11 @@ Public Class ecrans
             nuit_parent.AppendChild(noeud_enfant)
 
           Next
-          For index As Integer = 7 To array.Length - 1
-            arrayjours = array(index).Split("/")
+          For index As Integer = 7 To Pieces.Length - 1
+            arrayjours = Pieces(index).Split("/")
             noeud_parent = Xmld2.CreateElement("heure")
             noeud_parent.SetAttribute("numero", index - 6)
-            nodr.AppendChild(noeud_parent)
+            racine.AppendChild(noeud_parent)
 
             noeud_enfant = Xmld2.CreateElement("H")
             noeud_enfant.InnerXml = arrayjours(0)
@@ -313,7 +313,7 @@ Public Class ecrans
 
           ' These per-city files must exist before the favourites loop below, which loads them
           ' back by the same code.
-          Xmld2.Save(cheminCourant & "\xml\" & array(0).ToString & ".xml")
+          Xmld2.Save(cheminCourant & "\xml\" & Pieces(0) & ".xml")
         Next
 
       End If
