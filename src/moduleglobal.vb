@@ -166,14 +166,12 @@ Module moduleglobal
     ''' unknown unit returns the bare number with no suffix.
     ''' </summary>
     Public Function GetVent(ByVal Noeuds As Integer, Optional ByVal AvecUnite As Boolean = True) As String
-        Dim Vitesse As Integer = Noeuds
-        If Configuration.vent = "NDS" Then Return Vitesse & IIf(AvecUnite = True, langage.TXT(26), "")
-        If Configuration.vent = "KMH" Then Return Int(Vitesse * 1.852) & IIf(AvecUnite = True, " kmh", "")
-        If Configuration.vent = "MPH" Then Return Int(Vitesse * 1.852 / 1.6093487) & IIf(AvecUnite = True, " mph", "")
-        Return Vitesse
+        If Configuration.vent = "NDS" Then Return Noeuds & IIf(AvecUnite = True, langage.TXT(26), "")
+        If Configuration.vent = "KMH" Then Return Int(Noeuds * 1.852) & IIf(AvecUnite = True, " kmh", "")
+        If Configuration.vent = "MPH" Then Return Int(Noeuds * 1.852 / 1.6093487) & IIf(AvecUnite = True, " mph", "")
+        Return Noeuds
     End Function
     Public Function GetTemperature(ByVal Degres As Integer, Optional ByVal AvecUnite As Boolean = True) As String
-        Dim DegresCorrige As Integer = Degres
         If Configuration.temp = "F" Then
             ' Keeps one decimal by truncating: 21 gives 69.8. Any setting other than "F" means
             ' Celsius.
