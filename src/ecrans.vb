@@ -324,7 +324,7 @@ Public Class ecrans
       Dim valeur As String
 
       Dim noeud As XmlNode
-      ' Every slot is marked in tableau before any box is drawn, because each box checks whether
+      ' Every slot is marked in Occupe before any box is drawn, because each box checks whether
       ' its row neighbour is occupied. Any non-empty code also turns off the help text.
       For Each noeud In nodeListfavori
         Noposition = CType(noeud.Attributes("numero").Value, Integer)
