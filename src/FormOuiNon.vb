@@ -105,10 +105,6 @@ Public Class FormOuiNon
         End SyncLock
     End Sub
 
-    Private Sub FormOuiNon_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-
-    End Sub
-
     Private Sub FormOuiNon_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If _Mode = "ouinon" Then
             'Si clic dans bouton YES
